@@ -6,7 +6,6 @@ Imports System.IO
 Partial Public Class StabilityAnalyzer
 
 #Region "Support Classes"
-	Private Const tolerance As Double = 0.1
 #End Region
 
 

@@ -13,8 +13,6 @@ Partial Public Class StabilityAnalyzer
 #Region "Member Constants"
 
     'these constants are used in assigning banks... If modifying them, check the purpose on where they're used. 
-    'elevation tolerance used when matching foundation points to the assumed failure surface elevation
-    Const tolerance As Double = 0.1
 
 
     'Used to mark the starting active wedge distance during range scan for failure surface analysis. I'm not really sure what it signifies.

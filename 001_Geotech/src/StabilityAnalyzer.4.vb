@@ -3,11 +3,6 @@ Imports System.IO
 
 Partial Public Class StabilityAnalyzer
 
-    ''' <summary>
-    ''' This is the unit weight of water in pounds per cubic foot, so heads must be in feet to
-    ''' match.
-    ''' </summary>
-    Const Unit_Wt_H2O As Double = 62.5
 
     Public Function CalculateWeight(ByRef FSDistances As ArrayList, ByRef iStrata As Integer, ByVal StartPoint As Point, ByRef EndPoint As Point) As Double
         Dim C As Double

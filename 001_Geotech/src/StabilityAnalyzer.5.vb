@@ -10,7 +10,6 @@ Partial Public Class StabilityAnalyzer
 #End Region
 
 #Region " Classwide Definitions "
-	Private Const tolerance As Double = 1 / 10.0
 #End Region
 
 #Region " Public Methods "

@@ -5,7 +5,6 @@ Imports Geotech.Plotting
 
 Partial Public Class StabilityAnalyzer
 
-    Const RangeScanStartingActiveWedgeDistance As Int32 = 10
 
 
     ''' <summary>

@@ -5,10 +5,6 @@ Partial Public Class StabilityAnalyzer
 
 #Region " Class Members "
 
-    ''' <summary>
-    ''' Points closer than this in both X and Y count as one.
-    ''' </summary>
-    Const tolerance = 0.1
 
 #End Region
 

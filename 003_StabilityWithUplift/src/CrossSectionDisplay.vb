@@ -86,7 +86,7 @@ Public Class CrossSectionDisplay
     ''' -1 means no failure surface has been shown yet. N moves it forward one surface at a time.
     ''' </summary>
     Dim FailureSurfaceIndex As Integer
-    Dim MousePoint As Point
+    Dim MousePoint As System.Drawing.Point
     Dim TextBuffer As ArrayList
     Dim TextColor As ArrayList
     Dim TextCounter As Integer
@@ -146,7 +146,7 @@ Public Class CrossSectionDisplay
         TextBuffer = New ArrayList
         TextColor = New ArrayList
         TextCounter = 0
-        MousePoint = New Point
+        MousePoint = New System.Drawing.Point
 
         ProfileLookup = New Generic.Dictionary(Of Integer, System.Windows.Forms.DataVisualization.Charting.Series)
 

@@ -1,0 +1,3 @@
+Public Class AboutBox
+    Inherits Form
+End Class

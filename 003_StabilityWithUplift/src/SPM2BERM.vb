@@ -1,0 +1,3 @@
+Public Class SPM2BERM
+    Inherits Form
+End Class

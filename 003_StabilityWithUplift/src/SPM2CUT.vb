@@ -1,0 +1,3 @@
+Public Class SPM2CUT
+    Inherits Form
+End Class
