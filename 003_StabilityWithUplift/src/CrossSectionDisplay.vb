@@ -117,6 +117,7 @@ Public Class CrossSectionDisplay
         End If
 
         Dim nMenuItem As New System.Windows.Forms.ToolStripMenuItem
+        If Not RangeScan Then
         nMenuItem = Me.MenuStrip1.Items(0)
         ' Items are removed from the highest index down so that each RemoveAt leaves the earlier
         ' positions unchanged. In designer order this drops Offset (3), Run FS004 in Parallel (2)
@@ -125,9 +126,10 @@ Public Class CrossSectionDisplay
         nMenuItem.DropDownItems.RemoveAt(2)
         nMenuItem.DropDownItems.RemoveAt(1)
         ' Items(1) is the Range Scan menu, so the whole range scan menu comes off the menu strip.
-        ' Its handlers below run only if this removal is changed.
+        ' Its handlers below run only when RangeScan is "1".
         nMenuItem = Me.MenuStrip1.Items(1)
         Me.MenuStrip1.Items.RemoveAt(1)
+        End If
 
         'add any initialization after the InitializeComponent() call.
         'Create analyzer and listener
@@ -840,7 +842,7 @@ Public Class CrossSectionDisplay
 #Region "Routines to save output data to disk and Microstation"
 
     ''' <summary>
-    ''' This item is removed from the File menu in the constructor. The handler runs the external
+    ''' This item is removed from the File menu in the constructor unless RangeScan is "1". The handler runs the external
     ''' FS004 program under a DOS emulator on the same input, then opens a comparer on that output
     ''' and this program's report.
     ''' </summary>
@@ -1582,7 +1584,7 @@ Public Class CrossSectionDisplay
 #Region "New Program for Range Scan"
 
     ''' <summary>
-    ''' This item is also removed from the File menu in the constructor. It repeats the Open steps,
+    ''' This item is also removed from the File menu unless RangeScan is "1". It repeats the Open steps,
     ''' then shifts the profiles with OffsetProfiles before drawing. It does not set ValidInput.
     ''' </summary>
     Private Sub OffsetToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles OffsetToolStripMenuItem.Click
