@@ -2,7 +2,8 @@ Imports System.Windows.Forms
 Public Class StabilityFileWriter
 
     ''' <summary>
-    ''' WriteLength is capped at 25, so at most 26 locations are written per surface.
+    ''' WriteLength is capped at 25, so at most 25 locations after the critical one are written per
+    ''' surface.
     ''' </summary>
     Private Const MAX_PASSIVE_WEDGES_PER_FAILURE_SURFACE = 25
     Private Const MAX_PROFILE_POINTS_PER_LINE = 4
@@ -171,9 +172,9 @@ Public Class StabilityFileWriter
                 BufLine = BufLine + 1
                 buf = ""
                 NumberOfSurfaceLocations = 0
-                WriteLength = PassiveWedgeCnt - 1
+                WriteLength = PassiveWedgeCnt
                 If WriteLength > MAX_PASSIVE_WEDGES_PER_FAILURE_SURFACE Then WriteLength = MAX_PASSIVE_WEDGES_PER_FAILURE_SURFACE
-                For WedgeIndex = 0 To WriteLength
+                For WedgeIndex = 1 To WriteLength
                     buf = buf & failureSurface.PassiveWedgeLocations(WedgeIndex).ToString & " "
                     NumberOfSurfaceLocations = NumberOfSurfaceLocations + 1
                     ' Ten locations per line. Read takes any number of values per line.

@@ -1222,11 +1222,15 @@ Public Class CrossSectionDisplay
         Analyzer = StabilityInput.Analyzer
         If Analyzer.CheckProfiles() Then Analyzer.FixProfiles()
 
+        ' UpdateGraphicsDisplay sets FailureSurfaceIndex to -1, so the surfaces shown so far are
+        ' counted first and N then goes on after them.
+        Dim SurfacesShown As Integer = FailureSurfaceIndex
         UpdateGraphicsDisplay()
 
-        For j = 0 To FailureSurfaceIndex
+        For j = 0 To SurfacesShown
             AnalyzeAndDisplayFailureSurface(j)
         Next
+        FailureSurfaceIndex = SurfacesShown
 
         Chart1.ChartAreas("ChartArea1").AxisX.ScaleView.ZoomReset()
         Chart1.ChartAreas("ChartArea1").AxisY.ScaleView.ZoomReset()
