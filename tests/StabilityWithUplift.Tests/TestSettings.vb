@@ -1,25 +1,17 @@
-Imports System.Xml.Linq
+Imports System.Configuration
+Imports System.Reflection
 
 ''' <summary>
-''' Runs code in a new application domain whose config file is the test's own App.config with
-''' some appSettings changed, as the program reads them at its start.
+''' Sets an appSettings value as the program reads it, by changing the configuration that Mono's
+''' ConfigurationManager holds for this application.
 ''' </summary>
 Friend Module TestSettings
 
-    Friend Function DomainWithSettings(ByVal ParamArray Settings As String()) As AppDomain
-        Dim setup = AppDomain.CurrentDomain.SetupInformation
-        Dim config = XDocument.Load(setup.ConfigurationFile)
-        For i As Integer = 0 To Settings.Length - 1 Step 2
-            Dim key = Settings(i)
-            config.Root.Element("appSettings").Elements("add").First(Function(e) e.Attribute("key").Value = key).SetAttributeValue("value", Settings(i + 1))
-        Next
-        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString & ".config")
-        config.Save(file)
-        Return AppDomain.CreateDomain(file, Nothing, New AppDomainSetup With {.ApplicationBase = setup.ApplicationBase, .ConfigurationFile = file})
-    End Function
-
-    Friend Function Create(Of T)(ByVal Domain As AppDomain) As T
-        Return CType(Domain.CreateInstanceAndUnwrap(GetType(T).Assembly.FullName, GetType(T).FullName), T)
-    End Function
+    Friend Sub SetAppSetting(ByVal Key As String, ByVal Value As String)
+        ConfigurationManager.AppSettings.Get(Key) ' loads the configuration first
+        Dim system = GetType(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim config = CType(system.GetType.GetField("cfg", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(system), Configuration)
+        config.AppSettings.Settings(Key).Value = Value
+    End Sub
 
 End Module
