@@ -160,6 +160,44 @@ Public Class MainWindowJobTests
     End Sub
 
     <Fact>
+    Public Sub ExportToMicrostationDrawsTheAnalysisIntoTheDrawing()
+        Dim input = DataCopy("bank.upl")
+        Dim dgn = Path.Combine(Path.GetDirectoryName(input), "bank.dgn")
+        Using form = NewWindow()
+            OpenWith(form, form.OpenToolStripMenuItem, input)
+            Using answers As New DialogAnswers
+                form.MicrostationToolStripMenuItem.PerformClick()
+                Assert.Equal({"Analysis must be performed before exporting to Microstation."}, answers.Messages)
+            End Using
+            Key(form, Keys.N)
+            Dim fields As String = Nothing
+            Using answers As New DialogAnswers(Sub(f)
+                                                   Dim box = Function(name As String) DialogAnswers.AllControls(f).First(Function(c) c.Name = name)
+                                                   fields = box("textBoxSeedFile").Text & "|" & box("textBoxCellLibrary").Text
+                                                   Dim bin = Path.GetDirectoryName(GetType(MainWindowJobTests).Assembly.Location)
+                                                   box("textBoxSeedFile").Text = Path.Combine(bin, "seed.dgn")
+                                                   box("textBoxCellLibrary").Text = Path.Combine(bin, "cells.cel")
+                                                   box("textBoxOutputFile").Text = dgn
+                                                   DialogAnswers.Press("OK")(f)
+                                               End Sub)
+                form.MicrostationToolStripMenuItem.PerformClick()
+                Assert.Equal("Microstation DGN Created.", answers.Messages.Last)
+            End Using
+            Assert.Equal("seed.dgn|cells.cel", fields)
+            Dim listing = File.ReadAllLines(dgn)
+            Assert.Contains(listing, Function(l) l.StartsWith("model=Default LineString") AndAlso l.EndsWith("points=(0,100) (100,100) (150,80) (250,80)"))
+            Assert.Contains(listing, Function(l) l.StartsWith("model=Default Line ") AndAlso l.EndsWith("points=(0,95) (250,82)"))
+            Assert.Contains(listing, Function(l) l.EndsWith("text=""SAMPLE BANK WITH UPLIFT"""))
+            ' the critical active wedge runs from the failure surface up to the ground
+            Dim fs As FailureSurface = Analyzer(form).FailureSurfaces(0)
+            Dim wedge = CType(fs.ActiveWedgeSurfaces(fs.CriticalActiveWedge), ArrayList).Cast(Of Point).ToList()
+            Dim top = wedge.First(Function(p) p.Y = 100)
+            Assert.Contains(listing, Function(l) l.Contains(String.Format("points=({0},84) ({1},100)", wedge(0).X, top.X)))
+            Assert.Contains(listing, Function(l) l.StartsWith("model=Soil_Properties Text") AndAlso l.EndsWith("text=""CLAY"""))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExitAndClosingSaveTheLogAsRtf()
         Dim input = DataCopy("bank.upl")
         Dim log = Path.ChangeExtension(input, Nothing) & "_log.rtf"
