@@ -589,6 +589,8 @@ Public Class RangeScanner
 
         fileName = File_Name_Root
         plotFileRoot = String.Format("{0}\{1}", Output_Folder, fileName)
+        ' A scan of a .upl file has read no SS file, so the plot scales come from the analyzer.
+        If Me.SSFR Is Nothing Then Me.SSFR = New SSFileReader(Analyzer) With {.ESCALA = Analyzer.VerticalPlotScaleIncrement, .SCLFAC = Analyzer.HorizontalPlotScaleIncrement, .JSIDE = Analyzer.PlotDirectionControl}
         Analyzer.ExportToMultiStabilityPlotFile(plotFileRoot, Me.SSFR, Analyzer.TitleLine1, Analyzer.TitleLine2)
 
         If Not IsNothing(safetyReport) Then

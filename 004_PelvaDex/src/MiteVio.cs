@@ -268,7 +268,7 @@ namespace PelvaDex
         }
 
 
-        static void ProcessFiles(ArrayList alFiles, string sSeedFile, string sCellLibrary, string sOutputFolder)
+        internal static void ProcessFiles(ArrayList alFiles, string sSeedFile, string sCellLibrary, string sOutputFolder)
         {
             try
             {
@@ -285,7 +285,7 @@ namespace PelvaDex
                 string sPath0, sPath1;
 
                 bool bError = false;
-                for (int n = 0; n < nFiles; n += 2)
+                for (int n = 0; n + 1 < nFiles; n += 2)
                 {
                     sPath0 = (string)alFiles[n];
                     sPath1 = (string)alFiles[n + 1];
@@ -384,6 +384,7 @@ namespace PelvaDex
            GetAllUstnInstances();
             KillUstn();
             OpenWithStartInfo();
+            System.Windows.Forms.Application.ApplicationExit += new EventHandler(OnApplicationExit);
             ThisForm = new MainDlg();
             ThisForm.Show();
 

@@ -27,11 +27,10 @@ Friend Class DialogAnswers
             Handled.Add(f)
             Dim text = f.GetType.GetField("msgbox_text", Flags)
             If text IsNot Nothing Then Messages.Add(CStr(text.GetValue(f)))
-            If Answers.Count > 0 Then
-                Answers.Dequeue()(f)
-            ElseIf text IsNot Nothing Then
-                Press("OK")(f)
-            End If
+            ' Posted, so that the answer runs after this tick and a dialog that it opens in turn is
+            ' answered by a later tick.
+            Dim answer = If(Answers.Count > 0, Answers.Dequeue(), If(text IsNot Nothing, Press("OK"), Nothing))
+            If answer IsNot Nothing Then f.BeginInvoke(answer, f)
         Next
     End Sub
 

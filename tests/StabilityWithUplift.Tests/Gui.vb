@@ -10,7 +10,7 @@ Friend Module Gui
     Friend Function DataCopy(ByVal Name As String) As String
         Dim folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
         Directory.CreateDirectory(folder)
-        Dim target = Path.Combine(folder, Name)
+        Dim target = Path.Combine(folder, Path.GetFileName(Name))
         File.Copy(DataFile(Name), target)
         Return target
     End Function

@@ -1,0 +1,90 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Windows.Forms;
+using PelvaDex;
+using Xunit;
+
+namespace PlotLibrary.Tests
+{
+    /// <summary>Range Scan > Range Scan Plot: pairs of .P01/.P03 files drawn into one drawing.</summary>
+    public class RangeScanPlotTests
+    {
+        static string Bin => Path.GetDirectoryName(typeof(RangeScanPlotTests).Assembly.Location);
+
+        static string PlotFolder(params string[] names)
+        {
+            string folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString());
+            Directory.CreateDirectory(folder);
+            foreach (string name in names)
+                File.Copy(Path.Combine(Bin, "..", "..", "..", "..", "data", "plot", name), Path.Combine(folder, name));
+            return folder;
+        }
+
+        static Control Find(Control parent, string name)
+        {
+            return parent.Controls.Find(name, true).Single();
+        }
+
+        /// <summary>Opens the window as the menu does, fills it and presses Process.</summary>
+        static string[] Process(string dataFolder, string outputFolder)
+        {
+            RangeScanPlot.ShowDialog();
+            MainDlg dialog = RangeScanPlot.ThisForm;
+            try
+            {
+                Assert.Equal(RangeScanPlot.strProgramNameAndVersion, dialog.Text);
+                Assert.Equal("seed.dgn", Find(dialog, "textBoxSeedFile").Text);
+                Find(dialog, "textBoxDataFolder").Text = dataFolder;
+                Find(dialog, "textBoxSeedFile").Text = Path.Combine(Bin, "seed.dgn");
+                Find(dialog, "textBoxCellLibrary").Text = Path.Combine(Bin, "cells.cel");
+                Find(dialog, "textBoxOutputFolder").Text = outputFolder;
+                ((Button)Find(dialog, "buttonProcess")).PerformClick();
+                return ((ListBox)Find(dialog, "listBoxOutput")).Items.Cast<string>().ToArray();
+            }
+            finally
+            {
+                ((Button)Find(dialog, "buttonExit")).PerformClick();
+                RangeScanPlot.ThisForm = null;
+            }
+        }
+
+        [Fact]
+        public void ProcessDrawsEachPairOfPlotFilesIntoTheDrawing()
+        {
+            string data = PlotFolder("R20.P01", "R20.P03", "R30.P01", "R30.P03");
+            string output = PlotFolder();
+            string[] messages = Process(data, output);
+            Assert.Contains("Processing R20", messages);
+            Assert.Contains("Processing R30", messages);
+            Assert.Equal("Processing complete", messages.Last());
+            string[] listing = File.ReadAllLines(Path.Combine(output, "RSMPLATE.dgn"));
+            // each range's ground profile and wedges, on its own plate, and its title
+            Assert.Contains("model=Default LineString level=B-SECT-MCUT color=6 style=0 weight=0 points=(58.75,17) (38.75,17) (33.75,14.5) (23.75,14.5) (20.25,14.5)", listing);
+            Assert.Contains("model=Default LineString level=B-SECT-MCUT color=6 style=0 weight=0 points=(58.75,40) (38.75,40) (33.75,37.5) (23.75,37.5) (20.25,37.5)", listing);
+            Assert.True(listing.Count(l => l.StartsWith("model=Default LineString level=B-SECT-MCUT color=6 style=1")) >= 4);
+            Assert.Single(listing, l => l.EndsWith("text=\"SAMPLE RANGE R20\""));
+            Assert.Single(listing, l => l.EndsWith("text=\"SAMPLE RANGE R30\""));
+        }
+
+        [Fact]
+        public void AnOddNumberOfFilesOrAPairOutOfOrderIsReported()
+        {
+            string data = PlotFolder("R20.P01", "R20.P03", "R30.P01");
+            using (MessageBoxes boxes = new MessageBoxes())
+            {
+                string[] messages = Process(data, PlotFolder());
+                Assert.Equal(new[] { "Error, odd number of .P0n data files." }, boxes.Messages);
+                Assert.Contains("Processing R20", messages);
+                Assert.DoesNotContain("Processing R30", messages);
+            }
+            File.Move(Path.Combine(data, "R30.P01"), Path.Combine(data, "R10.P03"));
+            File.Copy(Path.Combine(data, "R20.P01"), Path.Combine(data, "R30.P01"));
+            using (MessageBoxes boxes = new MessageBoxes())
+            {
+                Process(data, PlotFolder());
+                Assert.Equal(new[] { "Error, data file extensions don't alternate in expected order" }, boxes.Messages);
+            }
+        }
+    }
+}
