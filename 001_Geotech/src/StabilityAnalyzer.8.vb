@@ -82,6 +82,8 @@ Partial Public Class StabilityAnalyzer
                 End If
                 BermProfile.Add(_profile(i))
             ElseIf _profile(i).X > cutOfBerm.X Then
+                ' With no vertex under the berm, the berm goes in before the first vertex past it.
+                If CreatedCut = False Then NewProfile.AddRange({BeginingOfCut, BeginingOfBerm, cutOfBerm}) : CreatedCut = True
                 Dim nsp As New SurfacePoint
                 nsp = _profile(i).Copy
                 NewProfile.Add(nsp)
@@ -155,6 +157,7 @@ Partial Public Class StabilityAnalyzer
                     End If
                     BermProfile.Add(TempProfile(i))
                 ElseIf TempProfile(i).X > cutOfBerm1.X Then
+                    If CreatedCut = False Then NewProfile.AddRange({BeginingOfCut1, BeginingOfBerm1, cutOfBerm1}) : CreatedCut = True
                     Dim nsp As New SurfacePoint
                     nsp = TempProfile(i).Copy
                     NewProfile.Add(nsp)
@@ -399,9 +402,9 @@ Partial Public Class StabilityAnalyzer
         NewProfile = New Profile
         newstuff = False
         For i = 0 To _profile.Count - 1
-            ' Points left of where the face meets the ground are kept. The first point at or
-            ' beyond it is replaced by the three cut points, and later points are kept only right
-            ' of the cut start.
+            ' Points left of where the face meets the ground are kept. The three cut points go in
+            ' before the first point at or beyond it, and points are kept only right of the cut
+            ' start.
             If _profile(i).X < cutOfBerm.X Then
                 Dim nsp As New SurfacePoint
                 nsp = _profile(i).Copy
@@ -412,6 +415,7 @@ Partial Public Class StabilityAnalyzer
                     NewProfile.Add(cutOfBerm)
                     NewProfile.Add(BeginingOfBerm)
                     NewProfile.Add(BeginingOfCut)
+                    If _profile(i).X > BeginingOfCut.X Then NewProfile.Add(_profile(i).Copy)
                 Else
                     If _profile(i).X > BeginingOfCut.X Then
                         Dim nsp As New SurfacePoint
@@ -421,6 +425,15 @@ Partial Public Class StabilityAnalyzer
                 End If
             End If
         Next
+        ' The cut-away area lies between the old ground and the cut face and berm.
+        Dim removed As New Profile
+        For Each pt As Point In _profile
+            If pt.X > cutOfBerm.X And pt.X < BeginingOfCut.X Then removed.Add(pt)
+        Next
+        removed.Add(BeginingOfCut)
+        removed.Add(BeginingOfBerm)
+        removed.Add(cutOfBerm)
+        XSectionArea = Calc.CalculateArea(removed)
         Dim x As Integer = 0
         ' Unlike the berm methods, this replaces the surface in place rather than pushing it down,
         ' and no stratum is added.
