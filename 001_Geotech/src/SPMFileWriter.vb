@@ -33,7 +33,7 @@ Public Class SPMFileWriter
         Dim SoilProps1 As SoilProperties
         Dim SoilProps2 As SoilProperties
         Dim n, ii, jj, k, m As Integer
-        ' X values of the header and profile points are shifted by 200 on output; the readers
+        ' X values of the header, borings and profile points are shifted by 200 on output; the readers
         ' subtract 200 from borings to undo the same offset.
         Dim XOFF As Double = 200
         Try
@@ -62,7 +62,7 @@ Public Class SPMFileWriter
             Line = 6
             ' Field order matches the reader: strata count, two borings, 1.3, the strata count
             ' again as the fifth token, then three zeros.
-            spf.WriteLine(String.Format("{0} {1} {2} {3} {4} {5} {6} {7}", Analyzer.NumberOfStrata, Analyzer.Borings(0), Analyzer.Borings(1), 1.3, Analyzer.NumberOfStrata, 0, 0, 0))
+            spf.WriteLine(String.Format("{0} {1} {2} {3} {4} {5} {6} {7}", Analyzer.NumberOfStrata, Analyzer.Borings(0) + XOFF, Analyzer.Borings(1) + XOFF, 1.3, Analyzer.NumberOfStrata, 0, 0, 0))
 
             'Soil Properties By Stratum
             Line = 7
