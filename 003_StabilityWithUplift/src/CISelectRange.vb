@@ -3,13 +3,13 @@ Imports Geotech
 
 Public Class CISelectRange
 
-    Private Const connStringCI As String = "Provider = Microsoft.Jet.OLEDB.4.0; Data Source = \\fileserver.example\data\prj\chstab\CI\CHANNELIMPROVEMENT.mdb"
-    Private Const connStringMiss As String = "Provider = Microsoft.Jet.OLEDB.4.0; Data Source = \\fileserver.example\data\prj\chstab\CI\Miss_Master.mdb"
-    Private Const connStringAtch As String = "Provider = Microsoft.Jet.OLEDB.4.0; Data Source = \\fileserver.example\data\prj\chstab\CI\Atch_Master.mdb"
-    Private Const connStringOldRiver As String = "Provider = Microsoft.Jet.OLEDB.4.0; Data Source = \\fileserver.example\data\prj\chstab\CI\OldRiver_Master.mdb"
+    Private ReadOnly connStringCI As String = System.Configuration.ConfigurationManager.AppSettings("ConnStringCI")
+    Private ReadOnly connStringMiss As String = System.Configuration.ConfigurationManager.AppSettings("ConnStringMiss")
+    Private ReadOnly connStringAtch As String = System.Configuration.ConfigurationManager.AppSettings("ConnStringAtch")
+    Private ReadOnly connStringOldRiver As String = System.Configuration.ConfigurationManager.AppSettings("ConnStringOldRiver")
     Private connStringRiverData As String
 
-    Private Const connStringGeotech As String = "Provider = Microsoft.ACE.OLEDB.12.0; Data Source = \\fileserver.example\data\Development\RangeScan\Geotech.accdb;Persist Security Info=False;"
+    Private ReadOnly connStringGeotech As String = System.Configuration.ConfigurationManager.AppSettings("ConnStringGeotech")
     Private Const Miss As String = "Mississippi"
     Private Const Atch As String = "Atchafalaya"
     Private Const OldRiver As String = "Old River"
@@ -222,7 +222,7 @@ Public Class CISelectRange
 
         'Add Profile to Analyzer
         Dim SSFileReader As New Geotech.SSFileReader(Analyzer)
-        SSFileReader.Read(ssFileName)
+        SSFileReader.Read(IO.Path.Combine(System.Configuration.ConfigurationManager.AppSettings("SubSurfaceFileDirectory"), ssFileName))
         ' The first profile loaded from the SS file is swapped for the surveyed profile. This
         ' needs the SS file to have produced at least one profile.
         Analyzer.Profiles.RemoveAt(0)

@@ -102,7 +102,10 @@ Namespace Global.System.Data.OleDb
             End While
             Dim cmd As New SqliteCommand(sql.ToString, Connection.Connection)
             For p As Integer = 0 To marker - 1
-                cmd.Parameters.AddWithValue("@p" & p, If(p < Parameters.Values.Count, Parameters.Values(p), DBNull.Value))
+                Dim value As Object = If(p < Parameters.Values.Count, Parameters.Values(p), DBNull.Value)
+                ' SQLite has no time type: a time of day is stored as its text.
+                If TypeOf value Is TimeSpan Then value = value.ToString()
+                cmd.Parameters.AddWithValue("@p" & p, value)
             Next
             Return cmd
         End Function

@@ -55,8 +55,15 @@ Friend Class DialogAnswers
         Return Parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function
 
+    ''' <summary>
+    ''' Disposes the dialogs too: Mono's finalizer of an undisposed dialog lays it out again and
+    ''' can fail once its owner is gone. A file dialog keeps its form for the next time.
+    ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
         Clock.Dispose()
+        For Each f In Handled
+            If Not f.IsDisposed AndAlso f.GetType.DeclaringType IsNot GetType(CommonDialog) Then f.Dispose()
+        Next
     End Sub
 
 End Class

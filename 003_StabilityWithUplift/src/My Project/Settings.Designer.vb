@@ -66,7 +66,7 @@ Namespace My
             End Set
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("0")>
+        <Global.System.Configuration.UserScopedSettingAttribute(), Global.System.Configuration.DefaultSettingValueAttribute("150")>
         Public Property txtBankAWOffset_Text() As String
             Get
                 Return CType(Me("txtBankAWOffset_Text"), String)

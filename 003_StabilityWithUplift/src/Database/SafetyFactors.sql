@@ -1,0 +1,22 @@
+-- Safety-factor database: ConnStringSafetyFactors. Each range scan adds a PROGRAM_RUNS row and
+-- one SAFETY row per range, with that run's RUN_ID.
+CREATE TABLE PROGRAM_RUNS (
+    RUN_ID INTEGER PRIMARY KEY AUTOINCREMENT,
+    PROGRAM_VERSION TEXT,
+    RUN_DATE TEXT,
+    RUN_TIME TEXT,
+    LOCATION_NAME TEXT,
+    SCAN_TYPE TEXT,
+    A_W_OFFSET REAL,
+    SURVEY TEXT
+);
+CREATE TABLE SAFETY (
+    STATION TEXT,
+    RANGE TEXT,
+    MIN_S_F REAL,
+    ELEVATION REAL,
+    LAYER INTEGER,
+    LOCATION TEXT,
+    FILENAME TEXT,
+    RUN_ID INTEGER
+);
