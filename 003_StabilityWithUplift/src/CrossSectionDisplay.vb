@@ -1151,6 +1151,9 @@ Public Class CrossSectionDisplay
         InputFile = IO.Path.Combine(pathtouserguide, "StabilityWithUplift_User_Guide.pdf")
         p = New Process
         p.StartInfo.FileName = InputFile
+        ' Mono cannot open a document through its association itself, so there the desktop's
+        ' opener is asked for it.
+        If Environment.OSVersion.Platform = PlatformID.Unix Then p.StartInfo.Arguments = """" & InputFile & """" : p.StartInfo.FileName = "xdg-open"
 
         ' Opens the PDF through its shell file association.
         p.Start()

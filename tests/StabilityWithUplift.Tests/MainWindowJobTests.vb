@@ -262,7 +262,7 @@ Public Class MainWindowJobTests
     End Sub
 
     <Fact>
-    Public Sub HelpShowsTheAboutBoxAndShipsTheUserGuide()
+    Public Sub HelpShowsTheAboutBoxAndOpensTheUserGuide()
         Using form = NewWindow()
             Dim title As String = Nothing
             Using New DialogAnswers(Sub(f)
@@ -272,8 +272,27 @@ Public Class MainWindowJobTests
                 form.AboutSELLANOStabilityWithUpliftToolStripMenuItem.PerformClick()
             End Using
             Assert.Equal("About Stability With Uplift", title)
-            ' the guide that Help > User Guide opens ships in the program's folder
-            Dim guide = Path.Combine(Path.GetDirectoryName(GetType(CrossSectionDisplay).Assembly.Location), "StabilityWithUplift_User_Guide.pdf")
+            ' the desktop's file association opens the guide: here a recording xdg-open
+            Dim bin = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString)
+            Directory.CreateDirectory(bin)
+            Dim opened = Path.Combine(bin, "opened.txt")
+            File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" > " & opened & vbLf)
+            Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("chmod", "+x " & Path.Combine(bin, "xdg-open")) With {.UseShellExecute = False}).WaitForExit()
+            Dim searchPath = Environment.GetEnvironmentVariable("PATH"), folder = Environment.CurrentDirectory
+            Environment.SetEnvironmentVariable("PATH", bin & ":" & searchPath)
+            Environment.CurrentDirectory = Path.GetDirectoryName(GetType(CrossSectionDisplay).Assembly.Location)
+            Try
+                form.UserGuideToolStripMenuItem.PerformClick()
+                For i = 1 To 100
+                    If File.Exists(opened) Then Exit For
+                    Threading.Thread.Sleep(50)
+                Next
+            Finally
+                Environment.SetEnvironmentVariable("PATH", searchPath)
+                Environment.CurrentDirectory = folder
+            End Try
+            Dim guide = File.ReadAllText(opened).Trim
+            Assert.Equal(Path.Combine(Path.GetDirectoryName(GetType(CrossSectionDisplay).Assembly.Location), "StabilityWithUplift_User_Guide.pdf"), guide)
             Assert.StartsWith("%PDF", File.ReadAllText(guide))
         End Using
     End Sub
