@@ -54,6 +54,12 @@ Public Class UplFilesScanTests
         Next
         Assert.StartsWith("      2000      R20", summary(3))
         Assert.StartsWith("      3000      R30", summary(4))
+        ' the folders are kept in the user settings, so the dialog shows them next time
+        Using dialog As New RSFileAnalysis
+            dialog.Show()
+            Assert.Equal(input, dialog.txtInputFolder.Text)
+            Assert.Equal(output, dialog.txtOutputFolder.Text)
+        End Using
     End Sub
 
     <Fact>
