@@ -149,8 +149,9 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
             Return New Double() {Minimum, Maximum}
         End Function
 
-        Friend Function ValueToPixel(ByVal Value As Double) As Single
-            Dim r = Area.PlotRectangle, v = ViewRange()
+        ''' <summary>The pixel of Value in the shown range View, which the caller works out once.</summary>
+        Friend Function ValueToPixel(ByVal Value As Double, ByVal View As Double()) As Single
+            Dim r = Area.PlotRectangle, v = View
             Dim f = (Value - v(0)) / (v(1) - v(0))
             If Vertical Then Return CSng(r.Bottom - f * r.Height)
             If IsReversed Then Return CSng(r.Right - f * r.Width)
@@ -408,10 +409,12 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
             Dim clip = g.Clip
             g.SetClip(r)
             Dim index = 0
+            ' The shown ranges come from all the data, so they are worked out once per paint.
+            Dim xView = a.AxisX.ViewRange(), yView = a.AxisY.ViewRange()
             For Each s As Series In Series
                 Dim c = If(s.Color.IsEmpty, BrightColors(index Mod BrightColors.Length), s.Color)
                 index += 1
-                Dim pts = s.Points.Select(Function(p) New PointF(a.AxisX.ValueToPixel(p.XValue), a.AxisY.ValueToPixel(p.YValues(0)))).ToArray()
+                Dim pts = s.Points.Select(Function(p) New PointF(a.AxisX.ValueToPixel(p.XValue, xView), a.AxisY.ValueToPixel(p.YValues(0), yView))).ToArray()
                 If s.ChartType = SeriesChartType.Line AndAlso pts.Length > 1 Then
                     Using pen As New Pen(c, s.BorderWidth) With {.DashStyle = DashStyleOf(s.BorderDashStyle)}
                         g.DrawLines(pen, pts)
@@ -457,13 +460,13 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
                 If Axis.MinorTickMark.Enabled Then
                     Dim minor = interval / 5
                     For value = Math.Ceiling(v(0) / minor) * minor To v(1) Step minor
-                        Dim p = Axis.ValueToPixel(value)
+                        Dim p = Axis.ValueToPixel(value, v)
                         If Axis.Vertical Then g.DrawLine(Pens.Black, r.Left - 3, p, r.Left, p) Else g.DrawLine(Pens.Black, p, r.Bottom, p, r.Bottom + 3)
                     Next
                 End If
                 For i = 0 To CInt(Math.Floor((v(1) - first) / interval + 0.000001))
                     Dim value = first + i * interval
-                    Dim p = Axis.ValueToPixel(value)
+                    Dim p = Axis.ValueToPixel(value, v)
                     Dim label = value.ToString(Axis.LabelStyle.Format)
                     Dim size = g.MeasureString(label, Font)
                     If Axis.Vertical Then
