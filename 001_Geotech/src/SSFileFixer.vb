@@ -221,19 +221,13 @@ NextStratum:
 
                 Profile = New Profile
                 ProfileCompleted = False
+                Dim ProfileLines As New List(Of String)
                 While Not ProfileCompleted       ' keep reading lines until BOR is created
                     CurInputLine = CurInputLine + 1
 
                     line = infile.ReadLine
                     outfile.WriteLine(line)
-
-                    ' Writes the same line a second time so the profile count grows with the
-                    ' inserted strata.
-                    If LastLineWriterIndex.Contains(RowCtr) Then
-                        outfile.WriteLine(line)
-                        RowCtr = RowCtr + 1
-                        If ProblemSizeOk And (RowCtr >= 17) Then Exit While
-                    End If
+                    ProfileLines.Add(line)
 
 
                     line = line.Trim
@@ -266,6 +260,13 @@ NextStratum:
                         End While
                     End If
                 End While
+                ' Writes the whole profile a second time so the profile count grows with the
+                ' inserted strata.
+                If LastLineWriterIndex.Contains(RowCtr) Then
+                    ProfileLines.ForEach(AddressOf outfile.WriteLine)
+                    RowCtr = RowCtr + 1
+                    If ProblemSizeOk And (RowCtr >= 17) Then Exit For
+                End If
             Next jProfile
         Catch ex As Exception
             ' CurInputLine counts the lines read so far, which gives the line to look at in the

@@ -287,7 +287,8 @@ Partial Public Class StabilityAnalyzer
         bermProfile = New Profile
         CreatedCut = False
         For i As Integer = 0 To _profile.Count - 1
-            ' This is the same removal as in AddBerm, with five new points replacing the span.
+            ' As in AddBerm, five new points replace the span, or go in before the first vertex
+            ' past it where no vertex lies under the berm.
             If _profile(i).X < BeginingOfBerm.X Then
                 Dim nsp As New SurfacePoint
                 nsp = _profile(i).Copy
@@ -303,6 +304,7 @@ Partial Public Class StabilityAnalyzer
                 End If
                 bermProfile.Add(_profile(i))
             ElseIf _profile(i).X > BeginingOfBerm2.X Then
+                If CreatedCut = False Then NewProfile.AddRange({BeginingOfBerm, EndOfBerm, cutOfBerm, EndOfPreviousBerm, BeginingOfBerm2}) : CreatedCut = True
                 Dim nsp As New SurfacePoint
                 nsp = _profile(i).Copy
                 NewProfile.Add(nsp)

@@ -41,7 +41,7 @@ Public Class SPM2BERM
 
     ''' <summary>
     ''' Reads the files' names and the numbers of the boxes, each named by its label. A message
-    ''' tells what is missing, and Nothing is returned.
+    ''' tells what is missing or where the UPL file cannot go, and Nothing is returned.
     ''' </summary>
     Friend Shared Function ReadFields(ByVal Form As Form, ByVal InputFile As String, ByVal OutputFile As String, ByVal ParamArray Boxes As TextBox()) As Double()
         If Not File.Exists(InputFile) Then
@@ -50,6 +50,10 @@ Public Class SPM2BERM
         End If
         If OutputFile = "" Then
             MessageBox.Show("Please enter the UPL file.")
+            Return Nothing
+        End If
+        If Not Directory.Exists(Path.GetDirectoryName(Path.GetFullPath(OutputFile))) Then
+            MessageBox.Show("The UPL file's folder does not exist.")
             Return Nothing
         End If
         Dim values(Boxes.Length - 1) As Double

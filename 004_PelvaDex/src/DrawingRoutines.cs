@@ -13,8 +13,8 @@ namespace PelvaDex
     {
         #region Member Variables
         private static MicroStationDGN.Transform3d g_transVal = new Transform3d();
-        private static int g_iPlateRowCount = 0;
-        private static int g_iPlateColumnCount = 0;
+        internal static int g_iPlateRowCount = 0;
+        internal static int g_iPlateColumnCount = 0;
 
         public static double g_dSPACING = 1;
         public static double g_dNOTESL = 1;

@@ -272,6 +272,10 @@ namespace PelvaDex
         {
             try
             {
+                // each run starts on the first plate, as the program did when it ran on its own
+                DrawingRoutines.g_iPlateRowCount = DrawingRoutines.g_iPlateColumnCount = 0;
+                DrawingRoutines.g_dPreviousMaxXPageSize = 0;
+                DrawingRoutines.g_PlateXSizeArray.Clear();
 
                 Dictionary<string, string[]> dictFiles = new Dictionary<string, string[]>();
 
@@ -384,6 +388,7 @@ namespace PelvaDex
            GetAllUstnInstances();
             KillUstn();
             OpenWithStartInfo();
+            System.Windows.Forms.Application.ApplicationExit -= OnApplicationExit; // registered once
             System.Windows.Forms.Application.ApplicationExit += new EventHandler(OnApplicationExit);
             ThisForm = new MainDlg();
             ThisForm.Show();

@@ -6,7 +6,7 @@ Public Class BermAndCutTests
 
     ''' <summary>Fills the dialog that the menu item opens, presses OK, then Exit if it stayed open.</summary>
     Private Shared Function Run(ByVal Item As Func(Of CrossSectionDisplay, ToolStripItem), ByVal Fields As Dictionary(Of String, String), Optional ByVal Check As String = Nothing) As List(Of String)
-        Using form = NewWindow()
+        Using form = NewWindow("1")
             Using answers As New DialogAnswers(Sub(f)
                                                    For Each field In Fields
                                                        f.Controls(field.Key).Text = field.Value
@@ -27,10 +27,10 @@ Public Class BermAndCutTests
         Return String.Join(" ", reader.Analyzer.Profiles(0).Cast(Of Point).Select(Function(p) String.Format("{0:0.#},{1:0.#}", p.X, p.Y)))
     End Function
 
-    Private Shared Function Berm(ByVal Input As String, ByVal Type As String, ByVal Elevation1 As String) As List(Of String)
+    Private Shared Function Berm(ByVal Input As String, ByVal Type As String, ByVal Elevation1 As String, Optional ByVal Elevation2 As String = "85", Optional ByVal Slope As String = "2", Optional ByVal Output As String = Nothing) As List(Of String)
         Return Run(Function(f) f.ToUPLToolStripMenuItem2, New Dictionary(Of String, String) From {
-            {"txtInputFile", Input}, {"txtElevation1", Elevation1}, {"txtWidth1", "5"}, {"txtSlope1", "2"},
-            {"txtElevation2", "85"}, {"txtWidth2", "5"}, {"txtSlope2", "2"}}, Type)
+            {"txtInputFile", Input}, {"txtOutputFile", If(Output, Path.ChangeExtension(Input, ".upl"))}, {"txtElevation1", Elevation1}, {"txtWidth1", "5"}, {"txtSlope1", Slope},
+            {"txtElevation2", Elevation2}, {"txtWidth2", "5"}, {"txtSlope2", Slope}}, Type)
     End Function
 
     <Fact>
@@ -46,7 +46,9 @@ Public Class BermAndCutTests
         Assert.Equal({"Berm added. Cross-section area = 43.75 sq. ft."}, Berm(input, "rdoSplit", "95"))
         Assert.Equal("200,100 300,100 312.5,95 317.5,95 337.5,85 342.5,85 352.5,80 450,80", Surface(Path.ChangeExtension(input, ".upl")))
         File.Delete(Path.ChangeExtension(input, ".upl"))
-        Assert.Equal({"Berm added. Cross-section area = 43.75 sq. ft."}, Berm(input, "rdoContinuous", "95"))
+        ' steeper faces: the continuous berm ends before the next ground vertex at 350,80
+        Assert.Equal({"Berm added. Cross-section area = 23.33 sq. ft."}, Berm(input, "rdoContinuous", "95", "93", "1"))
+        Assert.Equal("200,100 300,100 312.5,95 317.5,95 319.5,93 324.5,93 329.2,88.3 350,80 450,80", Surface(Path.ChangeExtension(input, ".upl")))
         Dim reader As New StabilityFileReader
         reader.Read(Path.ChangeExtension(input, ".upl"))
         ' the berm is a new rock stratum over the old ground
@@ -55,12 +57,11 @@ Public Class BermAndCutTests
     End Sub
 
     <Fact>
-    Public Sub ABermAboveTheGroundOrAMissingFieldIsRefused()
+    Public Sub ABermAboveTheGroundOrAnOutputInAMissingFolderIsRefused()
         Dim input = DataCopy("ss/R20.SS")
         Assert.Equal({"The berm was not added."}, Berm(input, "rdoSingle", "105"))
         Assert.False(File.Exists(Path.ChangeExtension(input, ".upl")))
-        Assert.Equal({"Elevation 2 must be a number."}, Run(Function(f) f.ToUPLToolStripMenuItem2, New Dictionary(Of String, String) From {
-            {"txtInputFile", input}, {"txtElevation1", "95"}, {"txtWidth1", "5"}, {"txtSlope1", "2"}}, "rdoSplit"))
+        Assert.Equal({"The UPL file's folder does not exist."}, Berm(input, "rdoSingle", "95", Output:=Path.Combine(input & "-none", "R20.upl")))
     End Sub
 
     <Fact>

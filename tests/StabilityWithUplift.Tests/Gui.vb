@@ -19,7 +19,9 @@ Friend Module Gui
         Return Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(Gui).Assembly.Location), "..", "..", "..", "..", "data", Name))
     End Function
 
-    Friend Function NewWindow() As CrossSectionDisplay
+    ''' <summary>The main window, built with the RangeScan setting given: "1" gives it the range-scan menus.</summary>
+    Friend Function NewWindow(Optional ByVal RangeScan As String = "0") As CrossSectionDisplay
+        SetAppSetting("RangeScan", RangeScan)
         Dim form As New CrossSectionDisplay
         form.Show()
         Application.DoEvents()

@@ -6,7 +6,9 @@ Public Class LibraryCallsTests
     Private Shared Function ReadSS(ByVal FileName As String) As StabilityAnalyzer
         Dim analyzer As New StabilityAnalyzer
         Dim reader As New SSFileReader(analyzer)
-        Assert.True(reader.Read(FileName))
+        Using New DialogAnswers
+            Assert.True(reader.Read(FileName))
+        End Using
         Return analyzer
     End Function
 
@@ -17,6 +19,8 @@ Public Class LibraryCallsTests
     <Fact>
     Public Sub SSFileFixerAddsATopCohesionStratumBelowAFrictionalOne()
         Dim input = DataCopy("ss/R30.SS")
+        ' each profile over two lines, as SSFileReader reads them
+        File.WriteAllText(input, File.ReadAllText(input).Replace(" 450 ", vbLf & "450 "))
         Dim output = Path.Combine(Path.GetDirectoryName(input), "fixed")
         Directory.CreateDirectory(output)
         Dim analyzer As New StabilityAnalyzer

@@ -6,7 +6,7 @@ Public Class UplFilesScanTests
     ''' <summary>Fills the dialog as a user does, presses Analyze Files, then Exit.</summary>
     Private Shared Function Scan(ByVal Input As String, ByVal Output As String, ByVal FromFile As String, ByVal ToFile As String, ByVal Bank As Boolean) As List(Of String)
         Dim messages As List(Of String) = Nothing
-        Using form = NewWindow()
+        Using form = NewWindow("1")
             Using answers As New DialogAnswers(Sub(f)
                                                    Dim dialog = CType(f, RSFileAnalysis)
                                                    dialog.txtInputFolder.Text = Input
@@ -14,6 +14,7 @@ Public Class UplFilesScanTests
                                                    dialog.cboFromFile.Text = FromFile
                                                    dialog.cboToFile.Text = ToFile
                                                    If Bank Then dialog.rdoBank.PerformClick() Else dialog.rdoLevee.PerformClick()
+                                                   If Bank Then dialog.txtBankAWOffset.Text = "120"
                                                    dialog.btnAnalyzeFiles.PerformClick()
                                                    dialog.btnExit.PerformClick()
                                                End Sub)
@@ -54,16 +55,20 @@ Public Class UplFilesScanTests
         Next
         Assert.StartsWith("      2000      R20", summary(3))
         Assert.StartsWith("      3000      R30", summary(4))
-        ' the folders are kept in the user settings, so the dialog shows them next time
+        ' the folders and Levee are kept in the user settings, which the program saves when it
+        ' ends, so the dialog shows them at the next start
+        Global.StabilityWithUplift.My.MySettings.Default.Save()
+        Global.StabilityWithUplift.My.MySettings.Default.Reload()
         Using dialog As New RSFileAnalysis
             dialog.Show()
             Assert.Equal(input, dialog.txtInputFolder.Text)
             Assert.Equal(output, dialog.txtOutputFolder.Text)
+            Assert.True(dialog.rdoLevee.Checked)
         End Using
     End Sub
 
     <Fact>
-    Public Sub ABankScanUsesTheOffsetAndItsOwnSummary()
+    Public Sub ABankScanUsesItsOffsetAndItsOwnSummary()
         Dim input = UplFolder()
         Dim output = Path.Combine(input, "out")
         Directory.CreateDirectory(output)
@@ -72,6 +77,8 @@ Public Class UplFilesScanTests
         Assert.Equal("REVETMENT=UPL  CI DATABASE SURVEY=UPL  BANK", summary(0))
         Assert.Equal(4, summary.Length)
         Assert.Contains("BANK", summary(3))
+        ' the active wedge starts 120 before the ground's -5 crossing at 170
+        Assert.Contains("A.W. LOC.   50.00 FT.", File.ReadAllText(Path.Combine(output, "R40.OUT")))
     End Sub
 
     <Fact>
