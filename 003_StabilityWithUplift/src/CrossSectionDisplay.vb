@@ -842,9 +842,9 @@ Public Class CrossSectionDisplay
 #Region "Routines to save output data to disk and Microstation"
 
     ''' <summary>
-    ''' This item is removed from the File menu in the constructor unless RangeScan is "1". The handler runs the external
-    ''' FS004 program under a DOS emulator on the same input, then opens a comparer on that output
-    ''' and this program's report.
+    ''' This item is removed from the File menu in the constructor unless RangeScan is "1". The
+    ''' handler runs the external FS004 program under a DOS emulator on the same input, then opens
+    ''' a comparer on that output and this program's report.
     ''' </summary>
     Private Sub TESTToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TESTToolStripMenuItem.Click
         Dim comparisonprogname, pathstring, pathtodos, comparisonparms, pathroot As String
@@ -1591,8 +1591,9 @@ Public Class CrossSectionDisplay
 #Region "New Program for Range Scan"
 
     ''' <summary>
-    ''' This item is also removed from the File menu unless RangeScan is "1". It repeats the Open steps,
-    ''' then shifts the profiles with OffsetProfiles before drawing. It does not set ValidInput.
+    ''' This item is also removed from the File menu unless RangeScan is "1". It repeats the Open
+    ''' steps, then shifts the profiles with OffsetProfiles before drawing. It does not set
+    ''' ValidInput.
     ''' </summary>
     Private Sub OffsetToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles OffsetToolStripMenuItem.Click
         Dim i As Integer

@@ -283,6 +283,7 @@ namespace PelvaDex
             // 
             // MainDlg
             // 
+            this.AutoScaleDimensions = new System.Drawing.SizeF(6F, 13F);
             this.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font;
             this.ClientSize = new System.Drawing.Size(554, 350);
             this.Controls.Add(this.listBoxOutput);

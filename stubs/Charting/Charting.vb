@@ -3,29 +3,21 @@
 ' It paints titles, axes with labels, grids, line and point series; converts pixels back to
 ' values; zooms by a dragged range; and prints the chart through a PrintDocument.
 Imports System.ComponentModel
-Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Drawing.Printing
-Imports System.Windows.Forms
 
 Namespace Global.System.Windows.Forms.DataVisualization.Charting
 
     Public Enum ChartColorPalette
-        None
         Bright
     End Enum
 
     Public Enum IntervalAutoMode
         FixedCount
-        VariableCount
     End Enum
 
     Public Enum ChartDashStyle
-        NotSet
         Dash
-        DashDot
-        DashDotDot
-        Dot
         Solid
     End Enum
 
@@ -36,9 +28,6 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
 
     Public Enum MarkerStyle
         None
-        Square
-        Circle
-        Diamond
         Triangle
     End Enum
 
@@ -222,7 +211,6 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
         Public Property ChartType As SeriesChartType = SeriesChartType.Line
         Public Property Color As Color = Color.Empty
         Public Property BorderDashStyle As ChartDashStyle = ChartDashStyle.Solid
-        Public Property BorderWidth As Integer = 1
         Public Property MarkerStyle As MarkerStyle = MarkerStyle.None
         Public Property MarkerSize As Integer = 5
         Public Property MarkerColor As Color = Color.Empty
@@ -364,9 +352,6 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
         Private Shared Function DashStyleOf(ByVal Style As ChartDashStyle) As DashStyle
             Select Case Style
                 Case ChartDashStyle.Dash : Return DashStyle.Dash
-                Case ChartDashStyle.DashDot : Return DashStyle.DashDot
-                Case ChartDashStyle.DashDotDot : Return DashStyle.DashDotDot
-                Case ChartDashStyle.Dot : Return DashStyle.Dot
                 Case Else : Return DashStyle.Solid
             End Select
         End Function
@@ -416,7 +401,7 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
                 index += 1
                 Dim pts = s.Points.Select(Function(p) New PointF(a.AxisX.ValueToPixel(p.XValue, xView), a.AxisY.ValueToPixel(p.YValues(0), yView))).ToArray()
                 If s.ChartType = SeriesChartType.Line AndAlso pts.Length > 1 Then
-                    Using pen As New Pen(c, s.BorderWidth) With {.DashStyle = DashStyleOf(s.BorderDashStyle)}
+                    Using pen As New Pen(c) With {.DashStyle = DashStyleOf(s.BorderDashStyle)}
                         g.DrawLines(pen, pts)
                     End Using
                 End If
@@ -443,10 +428,6 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
             Select Case Style
                 Case MarkerStyle.Triangle
                     g.FillPolygon(Brush, {New PointF(P.X, P.Y - h), New PointF(P.X - h, P.Y + h), New PointF(P.X + h, P.Y + h)})
-                Case MarkerStyle.Circle
-                    g.FillEllipse(Brush, P.X - h, P.Y - h, Size, Size)
-                Case MarkerStyle.Diamond
-                    g.FillPolygon(Brush, {New PointF(P.X, P.Y - h), New PointF(P.X - h, P.Y), New PointF(P.X, P.Y + h), New PointF(P.X + h, P.Y)})
                 Case Else
                     g.FillRectangle(Brush, P.X - h, P.Y - h, Size, Size)
             End Select

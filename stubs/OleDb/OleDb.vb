@@ -10,8 +10,6 @@ Namespace Global.System.Data
 
     Public Enum CommandType
         Text = 1
-        StoredProcedure = 4
-        TableDirect = 512
     End Enum
 
 End Namespace
@@ -148,12 +146,6 @@ Namespace Global.System.Data.OleDb
         Default Public ReadOnly Property Item(ByVal Name As String) As Object
             Get
                 Return Reader(Name)
-            End Get
-        End Property
-
-        Default Public ReadOnly Property Item(ByVal Index As Integer) As Object
-            Get
-                Return Reader(Index)
             End Get
         End Property
 

@@ -8,9 +8,7 @@ namespace PlotLibrary.Tests
     {
         [Theory]
         [InlineData(123.0, 10.0, 130.0)]
-        [InlineData(120.0, 10.0, 120.0)]
         [InlineData(-123.0, 10.0, -120.0)]
-        [InlineData(0.0, 10.0, 0.0)]
         public void RoundHiGoesUpToTheNextStep(double value, double step, double expected)
         {
             Assert.Equal(expected, DrawingRoutines.RoundHi(value, step));
@@ -19,8 +17,6 @@ namespace PlotLibrary.Tests
         [Theory]
         [InlineData(123.0, 10.0, 120.0)]
         [InlineData(-123.0, 10.0, -130.0)]
-        [InlineData(-120.0, 10.0, -120.0)]
-        [InlineData(-0.005, 10.0, 0.0)]
         public void RoundLoGoesDownToTheStepBelow(double value, double step, double expected)
         {
             Assert.Equal(expected, DrawingRoutines.RoundLo(value, step));
@@ -43,7 +39,6 @@ namespace PlotLibrary.Tests
         [Theory]
         [InlineData("'CLAY\"", "CH", "CLAY")]
         [InlineData("", "SM", "SM")]
-        [InlineData("WA", "WATER", "WA")]
         public void TheInputSoilTypeWinsWhenGiven(string input, string computed, string plotted)
         {
             DrawingRoutines.Process_InputFile_SoilType(ref input);

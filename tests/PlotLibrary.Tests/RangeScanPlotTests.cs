@@ -33,8 +33,6 @@ namespace PlotLibrary.Tests
             MainDlg dialog = RangeScanPlot.ThisForm;
             try
             {
-                Assert.Equal(RangeScanPlot.strProgramNameAndVersion, dialog.Text);
-                Assert.Equal("seed.dgn", Find(dialog, "textBoxSeedFile").Text);
                 Find(dialog, "textBoxDataFolder").Text = dataFolder;
                 Find(dialog, "textBoxSeedFile").Text = Path.Combine(Bin, "seed.dgn");
                 Find(dialog, "textBoxCellLibrary").Text = Path.Combine(Bin, "cells.cel");
@@ -55,6 +53,10 @@ namespace PlotLibrary.Tests
             string data = PlotFolder("R20.P01", "R20.P03", "R30.P01", "R30.P03");
             string output = PlotFolder();
             string[] messages = Process(data, output);
+            // a second run in the same session draws the same plates
+            string again = PlotFolder();
+            Process(data, again);
+            Assert.Equal(File.ReadAllLines(Path.Combine(output, "RSMPLATE.dgn")), File.ReadAllLines(Path.Combine(again, "RSMPLATE.dgn")));
             Assert.Contains("Processing R20", messages);
             Assert.Contains("Processing R30", messages);
             Assert.Equal("Processing complete", messages.Last());

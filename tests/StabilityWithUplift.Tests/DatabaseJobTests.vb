@@ -31,7 +31,7 @@ Public Class DatabaseJobTests
     <Fact>
     Public Sub NewFromTheCIDatabaseDrawsTheChosenRange()
         Dim databases As New TestDatabases
-        Using form = NewWindow()
+        Using form = NewWindow("1")
             Assert.Empty(NewFromCI(form, "B01", "1-500"))
             Assert.Equal("B01 1-500", form.Chart1.Titles(0).Text)
             ' the surface is the range's 2010 survey; the strata come from its SS file
@@ -45,10 +45,10 @@ Public Class DatabaseJobTests
     <Fact>
     Public Sub AnIncompleteChoiceARangeWithoutSurveyOrSSFileGivesTheirMessages()
         Dim databases As New TestDatabases
-        Using form = NewWindow()
+        Using form = NewWindow("1")
             Assert.Equal({"Please Fully Specify Range", "Could Not Create Profile."}, NewFromCI(form, "B01", ""))
             Assert.Equal({"No Data Found.", "Could Not Create Profile."}, NewFromCI(form, "C02", "5-000"))
-            databases.Execute("Miss", "INSERT INTO MASTER (REVETMENT_LOCATION, RANGE, DISTANCE, ""2010"") VALUES ('C02', '5-000', 0, 30)")
+            databases.Execute("Miss", "INSERT INTO MASTER (REVETMENT_LOCATION, RANGE, DISTANCE, ""2010"") VALUES (?, ?, ?, ?)", "C02", "5-000", 0, 30)
             Assert.Equal({"SS File Not Found.", "Could Not Create Profile."}, NewFromCI(form, "C02", "5-000"))
         End Using
     End Sub
@@ -57,7 +57,7 @@ Public Class DatabaseJobTests
     Public Sub RevetmentRangeScanWritesEachRangesFilesAndRows()
         Dim databases As New TestDatabases
         Dim messages As List(Of String)
-        Using form = NewWindow()
+        Using form = NewWindow("1")
             Using answers As New DialogAnswers(Sub(f)
                                                    Dim dialog = CType(f, RSRevetmentRange)
                                                    dialog.btnOK.PerformClick()
@@ -65,6 +65,7 @@ Public Class DatabaseJobTests
                                                    Choose(dialog.cboUpperRange, "1-000")
                                                    Choose(dialog.cboLowerRange, "2-000")
                                                    dialog.cboSurveyYear.Text = "2010"
+                                                   dialog.txtBankAWOffset.Text = "150"
                                                    dialog.btnOK.PerformClick()
                                                    dialog.btnExit.PerformClick()
                                                End Sub)
@@ -112,7 +113,7 @@ Public Class DatabaseJobTests
         Dim survey = DataCopy("survey/OTHER.svy")
         Dim ranges As String() = Nothing
         Dim messages As List(Of String)
-        Using form = NewWindow()
+        Using form = NewWindow("1")
             Using answers As New DialogAnswers(Sub(f)
                                                    Dim dialog = CType(f, RSRevetmentRange)
                                                    Assert.Equal({"OTHER BANK"}, dialog.cboName.Items.Cast(Of String))

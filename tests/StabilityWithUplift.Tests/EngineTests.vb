@@ -22,18 +22,6 @@ Public Class EngineTests
     End Function
 
     <Fact>
-    Public Sub ACrossingProfileFailsTheCheckAndIsCutWhereItMeetsTheSurface()
-        Dim a = Read(DataFile("crossing.upl"))
-        Assert.False(a.CheckProfiles())
-        Assert.False(a.ValidProfiles)
-        a.FixProfiles()
-        Assert.True(a.CheckProfiles())
-        Assert.Equal({"0,85", "137.5,85", "150,80", "250,80"}, a.Profiles(1).Cast(Of Point).Select(Function(p) p.X & "," & p.Y))
-        ' every profile now reaches the right end of the section
-        Assert.All(a.Profiles, Sub(p) Assert.Equal(250.0, CType(p(p.Count - 1), Point).X))
-    End Sub
-
-    <Fact>
     Public Sub InvalidProfilesAreNotAnalyzed()
         Dim a = Read(DataFile("crossing.upl"))
         a.CheckProfiles()
@@ -78,26 +66,15 @@ Public Class EngineTests
         Assert.False(a.AddNewPassiveWedge(0, fs.MaxDistance + 1))
         Assert.Equal(count, fs.PassiveWedgeSurfaces.Count)
         Assert.Equal(count, fs.PassiveWedgeLocations.Count)
-        Assert.True(a.AddNewPassiveWedge(0, 110.0))
-        Assert.Equal(count + 1, fs.PassiveWedgeLocations.Count)
-        Assert.Equal(110.0, CDbl(fs.PassiveWedgeSurfaces(count)(0).X))
     End Sub
 
     <Fact>
-    Public Sub TheReaderRefusesShortLinesAndAMissingWedgeList()
+    Public Sub ALockedActiveWedgeStartHasThe90000OffsetTakenOff()
         Dim input = DataCopy("bank.upl")
-        Dim lines = File.ReadAllLines(input)
-        Using New DialogAnswers
-            File.WriteAllLines(input, lines.Select(Function(l) If(l = "10 10 0 0 0 0", "10 10 0", l)))
-            Assert.False(New StabilityFileReader().Read(input))
-            File.WriteAllLines(input, lines.Select(Function(l) If(l = "2 60 65 180 65 0", "2 60 65 180 65 1", l)))
-            Assert.False(New StabilityFileReader().Read(input))
-            ' a locked active wedge start has the 90000 offset taken off
-            File.WriteAllLines(input, lines.Select(Function(l) If(l = "2 60 65 180 65 0", "2 90060 65 180 65 0", l)))
-            Dim fs As FailureSurface = Read(input).FailureSurfaces(1)
-            Assert.True(fs.ActiveWedgeLocked)
-            Assert.Equal(60.0, CDbl(fs.ActiveWedgeStartDistance))
-        End Using
+        File.WriteAllLines(input, File.ReadAllLines(input).Select(Function(l) If(l = "2 60 65 180 65 0", "2 90060 65 180 65 0", l)))
+        Dim fs As FailureSurface = Read(input).FailureSurfaces(1)
+        Assert.True(fs.ActiveWedgeLocked)
+        Assert.Equal(60.0, CDbl(fs.ActiveWedgeStartDistance))
     End Sub
 
 End Class

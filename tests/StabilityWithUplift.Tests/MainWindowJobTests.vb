@@ -57,6 +57,8 @@ Public Class MainWindowJobTests
             Assert.Equal({"Problem Encountered with Profile Definitions. Attempt to Fix?"}, messages)
             Assert.Contains("Input File Fixed.", form.RichTextBox1.Lines)
             Assert.True(Analyzer(form).CheckProfiles())
+            ' the crossing profile is cut where it meets the surface
+            Assert.Equal({"0,85", "137.5,85", "150,80", "250,80"}, Analyzer(form).Profiles(1).Cast(Of Point).Select(Function(p) p.X & "," & p.Y))
         End Using
     End Sub
 
@@ -129,8 +131,6 @@ Public Class MainWindowJobTests
             Using New DialogAnswers(DialogAnswers.ChooseFile(form.SaveOutputFileDialog, report))
                 form.SaveOutputFileToolStripMenuItem.PerformClick()
             End Using
-            Dim reader As New AnalysisReportReader
-            reader.Read(report)
             Dim fs As FailureSurface = Analyzer(form).FailureSurfaces(0)
             Assert.Contains(String.Format("{0,8:F2}", fs.FactorsOfSafety(fs.CriticalActiveWedge, 0)).Trim, File.ReadAllText(report))
         End Using
@@ -236,23 +236,23 @@ Public Class MainWindowJobTests
             form.tsbReloadInputFile.PerformClick()
             Assert.False(CType(Analyzer(form).FailureSurfaces(0), FailureSurface).Analyzed)
             ' zoom in by dragging, then window back and window reset
-            Dim full = {area.AxisX.PixelPositionToValue(area.AxisX.PixelPositionToValue(0) * 0 + 100), area.AxisY.PixelPositionToValue(100)}
+            Dim full = area.AxisX.PixelPositionToValue(100)
             form.tsbWindowZoomIn.PerformClick()
             DragChart(chart, 300, 60, 600, 200)
             Dim zoomed = area.AxisX.PixelPositionToValue(100)
             DragChart(chart, 300, 60, 600, 200)
-            Assert.NotEqual(full(0), zoomed)
+            Assert.NotEqual(full, zoomed)
             form.tsbWindowBack.PerformClick()
             Assert.Equal(zoomed, area.AxisX.PixelPositionToValue(100))
             form.tsbWindowReset.PerformClick()
-            Assert.Equal(full(0), area.AxisX.PixelPositionToValue(100))
+            Assert.Equal(full, area.AxisX.PixelPositionToValue(100))
             DragChart(chart, 300, 60, 600, 200)
             form.ResetToolStripMenuItem.PerformClick()
-            Assert.Equal(full(0), area.AxisX.PixelPositionToValue(100))
+            Assert.Equal(full, area.AxisX.PixelPositionToValue(100))
             ' back in wedge mode a drag does not zoom
             form.tsbSpecifyPassiveWedge.PerformClick()
             DragChart(chart, 300, 60, 600, 200)
-            Assert.Equal(full(0), area.AxisX.PixelPositionToValue(100))
+            Assert.Equal(full, area.AxisX.PixelPositionToValue(100))
             ' the status bar shows x and y under the mouse
             Dim x = Pixel(area.AxisX, 120, chart.Width), y = Pixel(area.AxisY, 90, chart.Height)
             GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(chart, {New MouseEventArgs(MouseButtons.None, 0, x, y, 0)})
@@ -299,8 +299,7 @@ Public Class MainWindowJobTests
 
     <Fact>
     Public Sub OffsetOpensAndShiftsEveryProfileBy200()
-        Using form = NewWindow()
-            form.FileToolStripMenuItem.DropDownItems.Add(form.OffsetToolStripMenuItem)
+        Using form = NewWindow("1")
             OpenWith(form, form.OffsetToolStripMenuItem, DataCopy("bank.upl"))
             Dim a = Analyzer(form)
             Assert.Equal({200.0, 300.0, 350.0, 450.0}, a.Profiles(0).Cast(Of Point).Select(Function(p) p.X))

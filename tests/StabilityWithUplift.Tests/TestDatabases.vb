@@ -13,7 +13,7 @@ Friend Class TestDatabases
         For Each name In {"BANK1.SS", "BANK2.SS"}
             File.Copy(DataFile("ss/" & name), Path.Combine(Folder, "SS", name))
         Next
-        Dim schema = Path.Combine(DataFile(""), "..", "..", "003_StabilityWithUplift", "src", "Database")
+        Dim schema = Path.Combine(Path.GetDirectoryName(GetType(StabilityWithUplift.CrossSectionDisplay).Assembly.Location), "Database")
         For Each db In {"CI:CI", "Miss:RiverData", "Geotech:Geotech", "SafetyFactors:SafetyFactors"}
             Dim names = db.Split(":"c)
             File.WriteAllBytes(FileOf(names(0)), {})
@@ -32,19 +32,19 @@ Friend Class TestDatabases
         Execute("Geotech", "INSERT INTO LIMITS VALUES (?,?,?)", "OTHER BANK", "OTH", "OTHLIMIT")
         For Each endPoint In {"B01,1-000,10,100+00", "B01,1-500,11,150+00", "B01,2-000,12,200+00", "C02,5-000,20,500+00"}
             Dim v = endPoint.Split(","c)
-            Execute("CI", "INSERT INTO END_POINTS (RIVER_CODE, YEAR, REVET_LOCATION, RANGE, SEQ_ID, STATION) VALUES (1, 2004, ?, ?, ?, ?)", v(0), v(1), CInt(v(2)), v(3))
+            Execute("CI", "INSERT INTO END_POINTS (RIVER_CODE, YEAR, REVET_LOCATION, RANGE, SEQ_ID, STATION) VALUES (?, ?, ?, ?, ?, ?)", 1, 2004, v(0), v(1), CInt(v(2)), v(3))
         Next
         For Each index In {"MRRLIMIT,1,BOHEMIA,B01,1-000,1-500,10,11,BANK1.SS", "MRRLIMIT,1,BOHEMIA,B01,2-000,2-000,12,12,BANK2.SS",
                            "OTHLIMIT,0,OTHER BANK,OTH,U-300,U-200,0,0,BANK1.SS", "OTHLIMIT,0,OTHER BANK,OTH,U-150,U-100,0,0,BANK2.SS"}
             Dim v = index.Split(","c)
-            Execute("Geotech", "INSERT INTO RANGE_INDEX VALUES (?,?,?,?,'BANK',?,?,?,?,?)", v(0), CInt(v(1)), v(2), v(3), v(4), v(5), CInt(v(6)), CInt(v(7)), v(8))
+            Execute("Geotech", "INSERT INTO RANGE_INDEX VALUES (?,?,?,?,?,?,?,?,?,?)", v(0), CInt(v(1)), v(2), v(3), "BANK", v(4), v(5), CInt(v(6)), CInt(v(7)), v(8))
         Next
         ' the 2010 survey of each range of B01: a bank falling from 30 + 2 i to -20 + 2 i
         For Each range In {"1-000", "1-500", "2-000"}
             Dim i = Array.IndexOf({"1-000", "1-500", "2-000"}, range)
             For Each point In {"0,30", "100,30", "200,-20", "300,-20"}
                 Dim v = point.Split(","c)
-                Execute("Miss", "INSERT INTO MASTER (REVETMENT_LOCATION, RANGE, DISTANCE, ""2010"") VALUES ('B01', ?, ?, ?)", range, CDbl(v(0)), CDbl(v(1)) + 2 * i)
+                Execute("Miss", "INSERT INTO MASTER (REVETMENT_LOCATION, RANGE, DISTANCE, ""2010"") VALUES (?, ?, ?, ?)", "B01", range, CDbl(v(0)), CDbl(v(1)) + 2 * i)
             Next
         Next
     End Sub

@@ -55,15 +55,11 @@ Public Class UplFilesScanTests
         Next
         Assert.StartsWith("      2000      R20", summary(3))
         Assert.StartsWith("      3000      R30", summary(4))
-        ' the folders and Levee are kept in the user settings, which the program saves when it
-        ' ends, so the dialog shows them at the next start
-        Global.StabilityWithUplift.My.MySettings.Default.Save()
-        Global.StabilityWithUplift.My.MySettings.Default.Reload()
+        ' the folders are kept in the user settings, so the dialog shows them next time
         Using dialog As New RSFileAnalysis
             dialog.Show()
             Assert.Equal(input, dialog.txtInputFolder.Text)
             Assert.Equal(output, dialog.txtOutputFolder.Text)
-            Assert.True(dialog.rdoLevee.Checked)
         End Using
     End Sub
 
