@@ -278,24 +278,35 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
 
     Public Class PrintingManager
         Private ReadOnly Chart As Chart
+        ''' <summary>Holds the printer and the page settings chosen in Print Setup.</summary>
         Public ReadOnly Property PrintDocument As New PrintDocument
 
         Friend Sub New(ByVal Chart As Chart)
             Me.Chart = Chart
-            AddHandler PrintDocument.PrintPage, Sub(sender, e) Chart.Draw(e.Graphics, e.MarginBounds)
         End Sub
 
+        ''' <summary>
+        ''' A document for one Print or Print Preview, with the chosen settings: Mono keeps the
+        ''' print controller of a document's last use, which blanks the next one.
+        ''' </summary>
+        Private Function NewDocument() As PrintDocument
+            Dim document As New PrintDocument With {.PrinterSettings = PrintDocument.PrinterSettings, .DefaultPageSettings = PrintDocument.DefaultPageSettings}
+            AddHandler document.PrintPage, Sub(sender, e) Chart.Draw(e.Graphics, e.MarginBounds, True)
+            Return document
+        End Function
+
         Public Sub Print(ByVal ShowPrintDialog As Boolean)
+            Dim document = NewDocument()
             If ShowPrintDialog Then
-                Using d As New PrintDialog With {.Document = PrintDocument}
+                Using d As New PrintDialog With {.Document = document}
                     If d.ShowDialog() <> DialogResult.OK Then Return
                 End Using
             End If
-            PrintDocument.Print()
+            document.Print()
         End Sub
 
         Public Sub PrintPreview()
-            Using d As New PrintPreviewDialog With {.Document = PrintDocument}
+            Using d As New PrintPreviewDialog With {.Document = NewDocument()}
                 d.ShowDialog()
             End Using
         End Sub
@@ -357,15 +368,16 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
         End Function
 
         ''' <summary>Paints the chart into Bounds: on the screen, or on a printed page.</summary>
-        Friend Sub Draw(ByVal g As Graphics, ByVal Bounds As Rectangle)
+        Friend Sub Draw(ByVal g As Graphics, ByVal Bounds As Rectangle, Optional ByVal Printing As Boolean = False)
             Dim saved = ClientRectangleOverride
             ClientRectangleOverride = Bounds
+            TextAsPaths = Printing
             Try
                 g.FillRectangle(Brushes.White, Bounds)
                 Dim y = Bounds.Top + 5
                 For Each t As Title In Titles
                     Dim size = g.MeasureString(t.Text, Font)
-                    g.DrawString(t.Text, Font, Brushes.Black, Bounds.Left + (Bounds.Width - size.Width) / 2, y)
+                    DrawText(g, t.Text, Bounds.Left + (Bounds.Width - size.Width) / 2, y)
                     y += Font.Height + 4
                 Next
                 For Each a As ChartArea In ChartAreas
@@ -377,6 +389,23 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
         End Sub
 
         Private ClientRectangleOverride As Rectangle? = Nothing
+        Private TextAsPaths As Boolean
+
+        ''' <summary>
+        ''' Writes Text at X, Y. On a printed page it is filled as a path, because Mono's printing
+        ''' sets DrawString's text 100/72 too far from the page's origin.
+        ''' </summary>
+        Private Sub DrawText(ByVal g As Graphics, ByVal Text As String, ByVal X As Single, ByVal Y As Single)
+            If Not TextAsPaths Then
+                g.DrawString(Text, Font, Brushes.Black, X, Y)
+                Return
+            End If
+            Using path As New GraphicsPath
+                Dim em = Font.GetHeight(g) * Font.FontFamily.GetEmHeight(Font.Style) / Font.FontFamily.GetLineSpacing(Font.Style)
+                path.AddString(Text, Font.FontFamily, Font.Style, em, New PointF(X, Y), StringFormat.GenericDefault)
+                g.FillPath(Brushes.Black, path)
+            End Using
+        End Sub
 
         Public Shadows ReadOnly Property ClientRectangle As Rectangle
             Get
@@ -453,15 +482,15 @@ Namespace Global.System.Windows.Forms.DataVisualization.Charting
                     If Axis.Vertical Then
                         If Axis.MajorGrid.Enabled Then g.DrawLine(grid, r.Left, p, r.Right, p)
                         g.DrawLine(Pens.Black, r.Left - 6, p, r.Left, p)
-                        g.DrawString(label, Font, Brushes.Black, r.Left - 7 - size.Width, p - size.Height / 2)
+                        DrawText(g, label, r.Left - 7 - size.Width, p - size.Height / 2)
                         If Axis.Area.AxisY2.Enabled Then
                             g.DrawLine(Pens.Black, r.Right, p, r.Right + 6, p)
-                            g.DrawString(label, Font, Brushes.Black, r.Right + 7, p - size.Height / 2)
+                            DrawText(g, label, r.Right + 7, p - size.Height / 2)
                         End If
                     Else
                         If Axis.MajorGrid.Enabled Then g.DrawLine(grid, p, r.Top, p, r.Bottom)
                         g.DrawLine(Pens.Black, p, r.Bottom, p, r.Bottom + 6)
-                        g.DrawString(label, Font, Brushes.Black, p - size.Width / 2, r.Bottom + 7)
+                        DrawText(g, label, p - size.Width / 2, r.Bottom + 7)
                     End If
                 Next
             End Using

@@ -160,6 +160,28 @@ Public Class MainWindowJobTests
     End Sub
 
     <Fact>
+    Public Sub PrintPreviewShowsTheChartEachTime()
+        Using form = NewWindow()
+            OpenWith(form, form.OpenToolStripMenuItem, DataCopy("bank.upl"))
+            For i = 1 To 2
+                Dim page As Bitmap = Nothing
+                Using New DialogAnswers(Sub(f)
+                                            Dim control = CType(f, PrintPreviewDialog).PrintPreviewControl
+                                            Dim pages = CType(GetType(PrintPreviewControl).GetField("page_infos", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(control), Drawing.Printing.PreviewPageInfo())
+                                            If pages IsNot Nothing AndAlso pages.Length > 0 Then page = New Bitmap(pages(0).Image)
+                                            f.Close()
+                                        End Sub)
+                    form.PrintPreviewToolStripMenuItem.PerformClick()
+                End Using
+                Assert.NotNull(page)
+                ' the chart's grey plot area is on the page
+                Dim pixels = From x In Enumerable.Range(0, page.Width \ 10) From y In Enumerable.Range(0, page.Height \ 10) Select page.GetPixel(10 * x, 10 * y).ToArgb
+                Assert.Contains(form.Chart1.ChartAreas(0).BackColor.ToArgb, pixels)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ExportToMicrostationDrawsTheAnalysisIntoTheDrawing()
         Dim input = DataCopy("bank.upl")
         Dim dgn = Path.Combine(Path.GetDirectoryName(input), "bank.dgn")
