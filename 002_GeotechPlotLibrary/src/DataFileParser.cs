@@ -150,7 +150,7 @@ namespace GeotechPlotLibrary
                 switch (sTypes[i])
                 {
                     case "F":
-                        if (!double.TryParse(sNewValue, out dTemp))
+                        if (!double.TryParse(sNewValue, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, out dTemp))
                         {
                             continue;
                         }

@@ -106,12 +106,15 @@ namespace GeotechPlotLibrary
 
         private void button1_Click(object sender, EventArgs e)
         {
-            FolderBrowserDialog folderDialog = new FolderBrowserDialog();
-            folderDialog.Description = "Select Folder with Data Files (defaults to *.dat)";
-            DialogResult dlgStatus = folderDialog.ShowDialog();
-            if (dlgStatus == DialogResult.OK)
+            SaveFileDialog save = new SaveFileDialog();
+            save.Filter = "Design Files (*.dgn)|*.dgn|All files (*.*)|*.*";
+            save.RestoreDirectory = true;
+            save.Title = "Select Output File";
+            save.OverwritePrompt = false; // Process asks before it overwrites
+            DialogResult saveStatus = save.ShowDialog();
+            if (saveStatus == DialogResult.OK)
             {
-                textBoxOutputFile.Text = folderDialog.SelectedPath;
+                textBoxOutputFile.Text = save.FileName;
             }
         }
 

@@ -386,6 +386,7 @@ namespace PelvaDex
             {
                 Console.WriteLine(ex.Message);
                 Console.WriteLine(ex.StackTrace);
+                return false;
             }
             return true;
         }
@@ -500,7 +501,7 @@ namespace PelvaDex
                     iIndex++;
                     if (iIndex > 8)
                     {
-                        sLine = line.Substring(0, 3).Trim();
+                        sLine = line.Substring(0, Math.Min(3, line.Length)).Trim();
 
                         if (sLine != null && !sLine.Equals(string.Empty))
                             iCount++;
@@ -724,7 +725,7 @@ namespace PelvaDex
                                 if (iIndex > 8)
                                 {
                                     iWedgeCount = 0;
-                                    if (int.TryParse(line.Substring(0, 3), out iWedgeCount))
+                                    if (int.TryParse(line.Substring(0, Math.Min(3, line.Length)), out iWedgeCount))
                                     {
                                         if (BuildWedgeBoxData(line, iIndex) == false)
                                             return false;
@@ -766,7 +767,7 @@ namespace PelvaDex
                 }
 
                 iIndex = 0;
-                for (; iIndex < lstDblXYCords.Count; iIndex += 2)
+                for (; iIndex + 1 < lstDblXYCords.Count; iIndex += 2)
                 {
                     MicroStationDGN.Point3d new_Point3d = new MicroStationDGN.Point3d();
                     new_Point3d.X = lstDblXYCords[iIndex];
@@ -778,6 +779,7 @@ namespace PelvaDex
             {
                 Console.WriteLine(e.Message + "Fail to build drawing information ");
                 Console.WriteLine(e.StackTrace);
+                return false;
             }
             return true;
         }

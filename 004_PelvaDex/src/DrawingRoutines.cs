@@ -1436,7 +1436,7 @@ namespace PelvaDex
                 string sPlateNumber = null;
                 foreach (string sLabel in DataFileParser.TitleBlockLabels)
                 {
-                    if (iLabel < 2)
+                    if (iLabel <= 2)
                     {
                         dTitleH = 0.128;
                         dTitleY -= 0.4;
@@ -1448,7 +1448,7 @@ namespace PelvaDex
                     }
                     else if (iLabel == 4)
                     {
-                        sPlateNumber = sLabel.Substring(15, 4);
+                        sPlateNumber = sLabel.PadRight(19).Substring(15, 4);
                         dTitleH = 0.128;
                         dTitleY = 1.8;
                     }
@@ -1857,19 +1857,20 @@ namespace PelvaDex
 
                 double dBufferSpace = 1;
 
-                x1 = dXDIS - dBufferSpace - dXEnd[iNL];
+                // the flags run from 1 to 7
+                x1 = dXDIS - dBufferSpace - dXEnd[iNL - 1];
                 x2 = dXDIS + dBufferSpace;
 
                 if (iNL == 5 && iNF == 5)
                     return elements;
 
-                String sText = sListTitle[iNL];
+                String sText = sListTitle[iNL - 1];
                 elements.Add(CreateText(x1 + 0.09, 18.05, 0.18, sText, 0, false));
-                elements.Add(CreateLineString(new double[]{x1 + dXEnd[iNL] + dBufferSpace, 18,x1 + dBufferSpace,18}, 2, true));
+                elements.Add(CreateLineString(new double[]{x1 + dXEnd[iNL - 1] + dBufferSpace, 18,x1 + dBufferSpace,18}, 2, true));
 
-                sText = sListTitle[iNF];
+                sText = sListTitle[iNF - 1];
                 elements.Add(CreateText(x2 + 0.09, 18.05, 0.18, sText, 0, false));
-                elements.Add(CreateLineString(new double[]{x2 + dXEnd[iNF] + dBufferSpace, 18.05, x2,18}, 2, true));
+                elements.Add(CreateLineString(new double[]{x2 + dXEnd[iNF - 1] + dBufferSpace, 18, x2,18}, 2, true));
             }
             catch (Exception er)
             {

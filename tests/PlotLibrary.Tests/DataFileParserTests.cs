@@ -1,4 +1,6 @@
+using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using PelvaDex;
 using Xunit;
 
@@ -42,6 +44,20 @@ namespace PlotLibrary.Tests
             File.WriteAllLines(Path.Combine(folder, "R20.P01"), lines);
             File.Copy(Data("R20.P03"), Path.Combine(folder, "R20.P03"));
             Assert.False(DataFileParser.OpenAndReadFiles(new[] { Path.Combine(folder, "R20.P03"), Path.Combine(folder, "R20.P01") }));
+        }
+
+        [Fact]
+        public void AShortLineAmongTheDataIsPassedOver()
+        {
+            string folder = Path.Combine(Path.GetTempPath(), System.Guid.NewGuid().ToString());
+            Directory.CreateDirectory(folder);
+            List<string> lines = File.ReadAllLines(Data("R20.P01")).ToList();
+            lines.Insert(31, "");
+            File.WriteAllLines(Path.Combine(folder, "R20.P01"), lines);
+            File.Copy(Data("R20.P03"), Path.Combine(folder, "R20.P03"));
+            Assert.True(DataFileParser.OpenAndReadFiles(new[] { Path.Combine(folder, "R20.P03"), Path.Combine(folder, "R20.P01") }));
+            // the crossover points after it are read
+            Assert.NotEmpty(DataFileParser.CrossOverPoints);
         }
     }
 }

@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Linq;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using PelvaDex;
 using Xunit;
@@ -51,6 +52,9 @@ namespace PlotLibrary.Tests
         public void ProcessDrawsEachPairOfPlotFilesIntoTheDrawing()
         {
             string data = PlotFolder("R20.P01", "R20.P03", "R30.P01", "R30.P03");
+            // title flags 7 and 1: lake side and floodway side
+            foreach (string p01 in Directory.GetFiles(data, "*.P01"))
+                File.WriteAllText(p01, File.ReadAllText(p01).Replace("   50   0   0   0", "   50   0   7   1"));
             string output = PlotFolder();
             string[] messages = Process(data, output);
             // a second run in the same session draws the same plates
@@ -67,6 +71,17 @@ namespace PlotLibrary.Tests
             Assert.True(listing.Count(l => l.StartsWith("model=Default LineString level=B-SECT-MCUT color=6 style=1")) >= 4);
             Assert.Single(listing, l => l.EndsWith("text=\"SAMPLE RANGE R20\""));
             Assert.Single(listing, l => l.EndsWith("text=\"SAMPLE RANGE R30\""));
+            // the title block's first two labels lie one under the other, and the block is finished
+            int first = Array.FindIndex(listing, l => l.EndsWith("text=\"      * RANGE SCAN STABILITY ANALYSIS *\""));
+            Assert.NotEqual(Regex.Match(listing[first], @"points=\S+").Value, Regex.Match(listing[first + 1], @"points=\S+").Value);
+            Assert.Equal(2, listing.Count(l => l.EndsWith("text=\"PLATE\"")));
+            // each side's title, underlined level
+            foreach (string title in new[] { "FLOODWAY SIDE", "LAKE SIDE" })
+            {
+                int i = Array.FindIndex(listing, l => l.EndsWith("text=\"" + title + "\""));
+                Assert.True(i >= 0, title);
+                Assert.Matches(@"points=\(\S+,18\) \(\S+,18\)$", listing[i + 1]);
+            }
         }
 
         [Fact]

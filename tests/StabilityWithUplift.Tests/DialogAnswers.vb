@@ -51,6 +51,11 @@ Friend Class DialogAnswers
                End Sub
     End Function
 
+    ''' <summary>Types the file name into the file dialog that shows and accepts it.</summary>
+    Public Shared Function ChooseFile(ByVal FileName As String) As Action(Of Form)
+        Return Sub(f) ChooseFile(CType(f.GetType.GetField("owner", Flags).GetValue(f), FileDialog), FileName)(f)
+    End Function
+
     Public Shared Function AllControls(ByVal Parent As Control) As IEnumerable(Of Control)
         Return Parent.Controls.Cast(Of Control).SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function

@@ -199,9 +199,9 @@ Public Class MainWindowJobTests
                                                    Dim bin = Path.GetDirectoryName(GetType(MainWindowJobTests).Assembly.Location)
                                                    box("textBoxSeedFile").Text = Path.Combine(bin, "seed.dgn")
                                                    box("textBoxCellLibrary").Text = Path.Combine(bin, "cells.cel")
-                                                   box("textBoxOutputFile").Text = dgn
+                                                   CType(box("button1"), Button).PerformClick() ' the output file's Browse
                                                    DialogAnswers.Press("OK")(f)
-                                               End Sub)
+                                               End Sub, DialogAnswers.ChooseFile(dgn))
                 form.MicrostationToolStripMenuItem.PerformClick()
                 Assert.Equal("Microstation DGN Created.", answers.Messages.Last)
             End Using
