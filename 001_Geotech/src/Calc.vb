@@ -382,11 +382,12 @@ Module Calc
                 Dim c As Double
                 c = Sqrt((pto2.X - pto3.X) * (pto2.X - pto3.X) + (pto2.Y - pto3.Y) * (pto2.Y - pto3.Y))
 
-                ' Calculate the Area of the Triangle using Heron's formula
+                ' Calculate the Area of the Triangle using Heron's formula. For three points in a
+                ' line, rounding can make the product slightly negative; the area is then 0.
                 Dim s As Double
                 s = (a + b + c) / 2
                 Dim area As Double
-                area = Sqrt(s * (s - a) * (s - b) * (s - c))
+                area = Sqrt(Max(0, s * (s - a) * (s - b) * (s - c)))
 
                 ' The normal error --> height of the right triangle
                 Dim norm_error As Double
@@ -420,25 +421,26 @@ Module Calc
     End Function
 
     Public Function RangeBetween(ByRef Range As String, ByRef UpstreamRange As String, ByRef DownstreamRange As String) As Boolean
-        ' Equality ignores case, but the U/D prefix checks below are case-sensitive.
+        ' Equality ignores case, but the U/D prefix checks below are case-sensitive. Ranges are
+        ' ordered by the number after the prefix and any dash, so "U10" lies above "U9".
+        Dim Number = Function(r As String) Val(Mid(r, 2).Replace("-", ""))
         If String.Equals(Range, UpstreamRange, StringComparison.OrdinalIgnoreCase) Or String.Equals(Range, DownstreamRange, StringComparison.OrdinalIgnoreCase) Then Return True
 
         If UpstreamRange.StartsWith("U") And DownstreamRange.StartsWith("U") Then
-            ' Ranges are compared as text. "U3" > "U2" > "U1" works, but "U10" sorts before "U9".
-            If (Range.StartsWith("U") AndAlso (UpstreamRange > Range And Range > DownstreamRange)) Then
+            If (Range.StartsWith("U") AndAlso (Number(UpstreamRange) > Number(Range) And Number(Range) > Number(DownstreamRange))) Then
                 Return True
             Else
                 Return False
             End If
         ElseIf UpstreamRange.StartsWith("D") And DownstreamRange.StartsWith("D") Then
-            If (Range.StartsWith("D") AndAlso (UpstreamRange < Range And Range < DownstreamRange)) Then
+            If (Range.StartsWith("D") AndAlso (Number(UpstreamRange) < Number(Range) And Number(Range) < Number(DownstreamRange))) Then
                 Return True
             Else
                 Return False
             End If
-        ElseIf Range.StartsWith("U") And Range > UpstreamRange Then 'Zero = downstream profile
+        ElseIf Range.StartsWith("U") AndAlso Number(Range) > Number(UpstreamRange) Then 'Zero = downstream profile
             Return False
-        ElseIf Range.StartsWith("D") And Range > DownstreamRange Then 'Zero = downstream profile
+        ElseIf Range.StartsWith("D") AndAlso Number(Range) > Number(DownstreamRange) Then 'Zero = downstream profile
             Return False
         Else
             Return True
@@ -465,7 +467,7 @@ Public Class CIRangeReader
             'Stores a specific year's ranged topographic data (Master table) into
             'lists SPDist (distance) and SPElev (elevation, or LIDAR if the elevation value is not available)
 
-            Dim tmpElev As Integer = -999
+            Dim tmpElev As Double = -999
 
             Dim surveyYearFound As Boolean = False
             Dim cnt As Integer = 0
@@ -487,8 +489,7 @@ Public Class CIRangeReader
 
                 tmpElev = -999
 
-                ' SurveyYear names a column of MASTER. The value goes into an Integer, so
-                ' fractional elevations are rounded.
+                ' SurveyYear names a column of MASTER.
                 tmpElev = rdr(SurveyYear)
 
                 ' -999 marks a missing survey value. LIDAR fills the gap only when it is above
@@ -540,17 +541,17 @@ Public Class CIRangeReader
     Public Function Read_2(ByVal River_Code As Integer, ByVal Baseline_Year As String, ByVal Revet_Code As String, ByVal Range As String, ByVal SurveyYear As String) As Profile
 
         Dim Prf As Profile
-        Dim X_CurrentField As Integer
-        Dim Y_CurrentField As Integer
+        Dim X_CurrentField As Double
+        Dim Y_CurrentField As Double
 
-        Dim Y_CurrentOffset As Integer
+        Dim Y_CurrentOffset As Double
 
 
         'First Stores the survey for the baseline year 
         Dim PrfHydro As New Profile
         Dim PrfHydroAnchorPoints As New Profile
-        Dim Y_HydroOffset As Integer
-        Dim X_HydroOffset As Integer
+        Dim Y_HydroOffset As Double
+        Dim X_HydroOffset As Double
         Prf = New Profile
 
         'Read using connection string
@@ -644,16 +645,18 @@ Public Class CIRangeReader
         Next
 
 
-        Dim YActual As Integer = -999
-        Dim XActual As Integer = -999
+        Dim YActual As Double = -999
+        Dim XActual As Double = -999
         For Each pt As SurfacePoint In Prf
             XActual = pt.X
             YActual = pt.Y
-            If PrfHydroAnchorPoints.Count > 0 Then
+            ' Sorted by distance, an anchor was found only if the first LIDAR point lies left of
+            ' the first survey point.
+            If PrfHydroAnchorPoints.Count > 0 AndAlso PrfHydroAnchorPoints(0).X < X_CurrentField Then
                 ' This interpolates along the straight line from the anchor to the first survey
                 ' point. With the anchor at (10,20) and the first survey point at (30,10), XActual
                 ' = 20 gives 10 - (10 * -10) / 20 = 15.
-                Y_CurrentOffset = CInt(Y_CurrentField - ((X_CurrentField - XActual) * (Y_CurrentField - Y_HydroOffset)) / (X_CurrentField - X_HydroOffset))
+                Y_CurrentOffset = Y_CurrentField - ((X_CurrentField - XActual) * (Y_CurrentField - Y_HydroOffset)) / (X_CurrentField - X_HydroOffset)
 
 
                 'Keep all the points that lie between the first and second profiles with an offset correction
@@ -670,8 +673,8 @@ Public Class CIRangeReader
                     FinalProfile.Add(pt.Clone)
                 End If
             Else
-                ' Without LIDAR points, every baseline point left of the first survey point is
-                ' kept unchanged.
+                ' Without LIDAR points left of the first survey point, every baseline point left
+                ' of it is kept unchanged.
                 If XActual < X_CurrentField Then
                     FinalProfile.Add(pt.Clone)
                 End If

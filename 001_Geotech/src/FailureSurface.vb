@@ -211,12 +211,10 @@ Public Class FailureSurface
         L_w = 0.0#
         R_w = 0.0#
         V_w = 0.0#
-        ' SelectorPair holds 1-based piezometric profile numbers, hence the -1. Only the stratum
-        ' above's lower selector is used here, unlike CalculateUpliftArray, which takes the larger
-        ' of two profiles.
-        lu = Analyzer.CalculateUpliftAtPoint(temppt1, Analyzer.PiezometricProfiles.Item(Analyzer.Strata.Item(StratumToCheck - 1).SelectorPair(1) - 1))
+        ' The uplift is the larger of two profiles, as CalculateUpliftArray stores it.
+        lu = GreatestUpliftAtPoint(temppt1)
         L_w = Analyzer.CalculateWeightAtPoint(temppt1)
-        ru = Analyzer.CalculateUpliftAtPoint(temppt2, Analyzer.PiezometricProfiles.Item(Analyzer.Strata.Item(StratumToCheck - 1).SelectorPair(1) - 1))
+        ru = GreatestUpliftAtPoint(temppt2)
         R_w = Analyzer.CalculateWeightAtPoint(temppt2)
         ' No sign change of weight minus uplift between the two ends means there is no balance
         ' point to find. This includes the case where either end balances exactly.
@@ -235,7 +233,7 @@ Public Class FailureSurface
                 GetEquilibriumPoint = False
                 Exit Function
             End If
-            V_u = Analyzer.CalculateUpliftAtPoint(v, Analyzer.PiezometricProfiles.Item(Analyzer.Strata.Item(StratumToCheck - 1).SelectorPair(1) - 1))
+            V_u = GreatestUpliftAtPoint(v)
             V_w = Analyzer.CalculateWeightAtPoint(v)
             If Abs(V_w - V_u) < 0.1 Then
                 found = True
@@ -254,6 +252,14 @@ Public Class FailureSurface
             End If
         Loop
         GetEquilibriumPoint = found
+    End Function
+    ''' <summary>
+    ''' SelectorPair holds 1-based piezometric profile numbers, hence the -1: the stratum's lower
+    ''' profile, or the upper one of the stratum below where that gives more uplift.
+    ''' </summary>
+    Private Function GreatestUpliftAtPoint(ByVal Pt As Point) As Double
+        GreatestUpliftAtPoint = Analyzer.CalculateUpliftAtPoint(Pt, Analyzer.PiezometricProfiles.Item(Analyzer.Strata.Item(StratumToCheck - 1).SelectorPair(1) - 1))
+        If StratumToCheck < Analyzer.NumberOfStrata Then GreatestUpliftAtPoint = Max(GreatestUpliftAtPoint, Analyzer.CalculateUpliftAtPoint(Pt, Analyzer.PiezometricProfiles.Item(Analyzer.Strata.Item(StratumToCheck).SelectorPair(0) - 1)))
     End Function
     Public Sub CalculateStrengthsAtPoint(ByVal StratumID As Integer, ByVal Pt As Point, ByRef CurrentStratStrength As Double, ByRef NextStratStrength As Double)
         Dim ST1 As Stratum = CType(Analyzer.Strata.Item(StratumID - 1), Stratum)

@@ -133,6 +133,7 @@ Public Class Profile
         For I As Integer = 0 To Me.Count - 1
             Pf.Add(MyBase.Item(I).Clone())
         Next
+        Pf.Merge = Merge
         Pf.SpecifiedElevationOnly = SpecifiedElevationOnly
         Pf.SpecifiedElevation = SpecifiedElevation
         Return Pf
@@ -143,6 +144,7 @@ Public Class Profile
             ' Item returns Object, so Copy is bound at run time and each element must expose it.
             Pf.Add(MyBase.Item(I).Copy())
         Next
+        Pf.Merge = Merge
         Pf.SpecifiedElevationOnly = SpecifiedElevationOnly
         Pf.SpecifiedElevation = SpecifiedElevation
         Return Pf

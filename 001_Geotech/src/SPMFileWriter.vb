@@ -36,12 +36,15 @@ Public Class SPMFileWriter
         ' X values of the header, borings and profile points are shifted by 200 on output; the readers
         ' subtract 200 from borings to undo the same offset.
         Dim XOFF As Double = 200
+        ' Numbers are written with a decimal point whatever the machine's culture, as the readers
+        ' split pairs on commas.
+        Dim Invariant As IFormatProvider = Globalization.CultureInfo.InvariantCulture
         Try
 
             Line = 1
             ' Six values of width 8 with one decimal and four integers of width 3, so XHL = 50 is
             ' written as "   250.0".
-            spf.WriteLine(String.Format("{0,8:F1}{1,8:F1}{2,8:F1}{3,8:F1}{4,8:F1}{5,8:F1}{6,3}{7,3}{8,3}{9,3}", _
+            spf.WriteLine(String.Format(Invariant, "{0,8:F1}{1,8:F1}{2,8:F1}{3,8:F1}{4,8:F1}{5,8:F1}{6,3}{7,3}{8,3}{9,3}", _
                           XHL + XOFF, VHL, TEL, BEL, ESCALA, SCLFAC, IWPN, JSIDE, N1111, N2222))
 
 
@@ -62,7 +65,7 @@ Public Class SPMFileWriter
             Line = 6
             ' Field order matches the reader: strata count, two borings, 1.3, the strata count
             ' again as the fifth token, then three zeros.
-            spf.WriteLine(String.Format("{0} {1} {2} {3} {4} {5} {6} {7}", Analyzer.NumberOfStrata, Analyzer.Borings(0) + XOFF, Analyzer.Borings(1) + XOFF, 1.3, Analyzer.NumberOfStrata, 0, 0, 0))
+            spf.WriteLine(String.Format(Invariant, "{0} {1} {2} {3} {4} {5} {6} {7}", Analyzer.NumberOfStrata, Analyzer.Borings(0) + XOFF, Analyzer.Borings(1) + XOFF, 1.3, Analyzer.NumberOfStrata, 0, 0, 0))
 
             'Soil Properties By Stratum
             Line = 7
@@ -70,10 +73,10 @@ Public Class SPMFileWriter
             ' readers parse; CohesionAtTop is left out because readers derive it.
             For i = 0 To Analyzer.NumberOfStrata - 1
                 Stratum = Analyzer.Strata(i)
-                fs = Stratum.SoilFrictionAngle.ToString & " "
+                fs = Stratum.SoilFrictionAngle.ToString(Invariant) & " "
                 SoilProps1 = Stratum.SoilProps(0)
                 SoilProps2 = Stratum.SoilProps(1)
-                fs += String.Format("{0} {1} {2} {3} {4} {5} ", SoilProps1.UnitWtAtCenter,
+                fs += String.Format(Invariant, "{0} {1} {2} {3} {4} {5} ", SoilProps1.UnitWtAtCenter,
                                      SoilProps2.UnitWtAtCenter, SoilProps1.CohesionAtCenter,
                                      SoilProps2.CohesionAtCenter, SoilProps1.CohesionAtBottom,
                                      SoilProps2.CohesionAtBottom)
@@ -117,7 +120,7 @@ Public Class SPMFileWriter
                 ' line of two.
                 For ii = 0 To Profile.Count
                     If ii <> Profile.Count _
-                    Then fs = fs + String.Format("{0:F2} {1:F2} ", Profile(ii).X + XOFF, Profile(ii).Y) _
+                    Then fs = fs + String.Format(Invariant, "{0:F2} {1:F2} ", Profile(ii).X + XOFF, Profile(ii).Y) _
                     Else fs = fs + "9999.9 0"
                     nPt = nPt + 1
                     If nPt >= NumberOfPtsPerLine Then
@@ -156,7 +159,7 @@ Public Class SPMFileWriter
                 Line = Line + 1
                 For k = 0 To Profile.Count
                     If k <> Profile.Count _
-                    Then fs = fs + String.Format("{0},{1} ", Profile(k).X + XOFF, Profile(k).Y) _
+                    Then fs = fs + String.Format(Invariant, "{0},{1} ", Profile(k).X + XOFF, Profile(k).Y) _
                     Else fs = fs + "9999.9,0"
                     m = m + 1
                     If m >= NumberOfPtsPerLine Then
@@ -194,7 +197,7 @@ Public Class SPMFileWriter
                 Line = Line + 1
                 For k = 0 To Profile.Count
                     If k <> Profile.Count _
-                    Then fs = fs + String.Format("{0},{1} ", Profile(k).X + XOFF, Profile(k).Y) _
+                    Then fs = fs + String.Format(Invariant, "{0},{1} ", Profile(k).X + XOFF, Profile(k).Y) _
                     Else fs = fs + "9999.9,0"
                     m = m + 1
                     If m >= NumberOfPtsPerLine Then

@@ -321,7 +321,8 @@ Partial Public Class StabilityAnalyzer
 			Dim bank As Profile = Profiles(0)
 			If Scan_Type = ScanType.Bank Then
 				' Walks the ground profile from right to left and stops at the first point at or
-				' above -5. Points below -5 are skipped. If no point qualifies, StartX stays 0.
+				' above -5. Points below -5 are skipped. If no point qualifies, or the last point
+				' already lies above -5 so that no segment crosses it, StartX stays 0.
 				For i As Integer = bank.Count - 1 To 0 Step -1
 					If bank(i).Y < -5 Then Continue For
 					If bank(i).Y = -5 Then
@@ -329,6 +330,7 @@ Partial Public Class StabilityAnalyzer
 						StartX = bank(i).X
 						Exit For
 					End If
+					If i = bank.Count - 1 Then Exit For
 					Dim LX, LY, RX, RY, b, m As Double
 					LX = bank(i).X
 					LY = bank(i).Y
@@ -637,6 +639,9 @@ Partial Public Class StabilityAnalyzer
 				'we have only one passive wedge at this time w/ one paw
 				DP = fs.CalculatePassiveWedgeForce(0)
 				If DP < 0 Then DP = 0
+				' As in the searches above, a passive wedge that outweighs the driving force is
+				' skipped, so no negative FS becomes the minimum.
+				If CritDA < DP Then Continue For
 				RP = fs.CalculatePassiveWedgeResistance(0)
 				If RP < 0 Then RP = 0
 				RB = fs.CalculateCentralBlockResistance(CAW_X, distance)

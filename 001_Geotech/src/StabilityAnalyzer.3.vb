@@ -83,7 +83,9 @@ Partial Public Class StabilityAnalyzer
 
                     'Hit this point only if assumed failure surface elevation value
                     'is between two elevation values. Compute the X value at which
-                    ' assumed failure surface elevation is exactly met.
+                    ' assumed failure surface elevation is exactly met. A first point already below
+                    ' has no point before it, and MaxX stays 0 as when no point lies below.
+                    If j = 0 Then Exit For
                     MaxX = iProfile(j - 1).X
                     Dim slope As Double
                     Dim x1 As Double = iProfile(j - 1).X
@@ -643,6 +645,9 @@ Partial Public Class StabilityAnalyzer
                 Pas0 = fs.CalculatePassiveWedgeForce(0)
 
                 If Pas0 < 0.0F Then Pas0 = 0
+                ' As in the searches above, a passive wedge that outweighs the critical active
+                ' force is dropped without a report row, so no negative FS becomes the minimum.
+                If Act < Pas0 Then Continue For
 
                 ResB0 = fs.CalculatePassiveWedgeResistance(0)
 
@@ -812,6 +817,8 @@ Partial Public Class StabilityAnalyzer
             ' must equal the position of the new location.
             ts.TraceEvent(TraceEventType.Information, 2, sLogMsg)
             Trace.WriteLine(sLogMsg)
+            fsnew.PassiveWedgeLocations.RemoveAt(iNew)
+            fsnew.PassiveWedgeSurfaces.RemoveAt(lError)
             Return False
         End If
 

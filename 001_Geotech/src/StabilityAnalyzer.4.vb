@@ -125,6 +125,10 @@ Partial Public Class StabilityAnalyzer
             Profile_Area = 0#
             Part_Area = 0#
             Profile_Area = 0#
+            ' The slab's bottom corners lie where the stratum below ended, at the elevations
+            ' reached so far.
+            Dim Bottom_1 As New Point(Pt_1.X, Elevation1)
+            Dim Bottom_2 As New Point(Pt_2.X, Elevation2)
             Dim Intersect_Pt = New Point
 
             Intersect = Calc.GetIntersectionPoint(Poly_1, Profiles(I), Intersect_Pt)
@@ -152,17 +156,18 @@ Partial Public Class StabilityAnalyzer
             VolumeFactor = 0#
             PartWeight = 0#
             Pt_Coll = New Polyline
-            Pt_Coll.Add(Pt_1)
+            ' The outline runs counterclockwise: bottom left, bottom right, top right, top left.
+            Pt_Coll.Add(Bottom_1)
+            Pt_Coll.Add(Bottom_2)
             ' A stratum with no thickness at one end leaves that corner out of the outline.
-            If Profile_Area > 0 Then
-                Pt_Coll.Add(Intersect_Pt)
-            End If
-            Pt_Coll.Add(Pt_2)
             If Part_Area > 0 Then
                 Pt_Coll.Add(Intersect_Pt2)
             End If
-            ' Repeating Pt_1 closes the outline so the last edge enters the sum.
-            Pt_Coll.Add(Pt_1)
+            If Profile_Area > 0 Then
+                Pt_Coll.Add(Intersect_Pt)
+            End If
+            ' Repeating the first corner closes the outline so the last edge enters the sum.
+            Pt_Coll.Add(Bottom_1)
 
             For iPt = 0 To Pt_Coll.Count - 2
                 ' Summed over the closed outline, (x_i + x_i+1) times (x_i*y_i+1 - x_i+1*y_i) is

@@ -14,7 +14,7 @@ Public Class SurveyCrossSectionReader
 
         Using conn As New OleDb.OleDbConnection(ConnString)
 
-            Dim Lidar As Integer = -999
+            Dim Lidar As Double = -999
             Dim Found As Boolean = False
 
             Dim Count As Integer = 0
@@ -35,12 +35,12 @@ Public Class SurveyCrossSectionReader
                 Lidar = -999
 
                 ' A survey-year value of -999 means no reading, so the LIDAR column is tried next.
-                Lidar = CInt(reader(SurveyYear))
+                Lidar = CDbl(reader(SurveyYear))
 
                 If Lidar = -999 Then
 
                     If reader("LIDAR") > -900 Then
-                        Lidar = CInt(reader("LIDAR"))
+                        Lidar = CDbl(reader("LIDAR"))
                     End If
 
                 End If
@@ -98,9 +98,9 @@ Public Class SurveyCrossSectionReader
 
         ' Each name gets its own New Profile.
         Dim LidarProfile, BaseProfile, HydroProfile As New Profile
-        Dim HXint, HYint As Integer
+        Dim HXint, HYint As Double
 
-        Dim BaseX_Int, BaseY_Int, LidarX As Integer
+        Dim BaseX_Int, BaseY_Int, LidarX As Double
         Dim Lidar As Integer = -999
         Dim Found As Boolean = False
 
@@ -165,8 +165,8 @@ Public Class SurveyCrossSectionReader
 
         ' BaseX_Int and LidarX hold the first hydro point's distance and elevation.
         If HydroProfile.Count > 0 Then
-            BaseX_Int = CInt(HydroProfile.Item(0).X)
-            LidarX = CInt(HydroProfile.Item(0).Y)
+            BaseX_Int = HydroProfile.Item(0).X
+            LidarX = HydroProfile.Item(0).Y
         End If
 
         ' Rows arrive sorted by distance, so lidar points are taken only until the first hydro
@@ -177,24 +177,26 @@ Public Class SurveyCrossSectionReader
             End If
             p.Add(sp.Clone())
 
-            HYint = CInt(sp.Y)
-            HXint = CInt(sp.X)
+            HYint = sp.Y
+            HXint = sp.X
 
         Next
 
-        Dim YInt As Integer = -999
-        Dim XInt As Integer = -999
+        Dim YInt As Double = -999
+        Dim XInt As Double = -999
 
         For Each sp As Geotech.SurfacePoint In BaseProfile
-            XInt = CInt(sp.X)
-            YInt = CInt(sp.Y)
+            XInt = sp.X
+            YInt = sp.Y
 
-            If LidarProfile.Count > 0 Then
+            ' Sorted by distance, the first lidar point is kept only if some lidar point lies
+            ' before the first hydro distance.
+            If LidarProfile.Count > 0 AndAlso LidarProfile(0).X < BaseX_Int Then
 
                 ' Straight line from the last kept lidar point (HXint, HYint) to the first hydro
                 ' point (BaseX_Int, LidarX), evaluated at XInt. Example: lidar (100, 50), hydro
                 ' (200, 30), XInt 150 gives 30 - (50 * -20) / 100 = 40.
-                BaseY_Int = CInt(LidarX - ((BaseX_Int - XInt) * (LidarX - HYint)) / (BaseX_Int - HXint))
+                BaseY_Int = LidarX - ((BaseX_Int - XInt) * (LidarX - HYint)) / (BaseX_Int - HXint)
 
                 ' Only base points strictly between the two surveys and above that line are kept;
                 ' any higher than the last lidar point are clamped to its height and tagged FLT.
@@ -206,8 +208,8 @@ Public Class SurveyCrossSectionReader
                     p.Add(sp.Clone())
                 End If
             Else
-                ' With no lidar points, base points fill the whole span before the first hydro
-                ' distance.
+                ' With no lidar points before the first hydro distance, base points fill the whole
+                ' span before it.
                 If XInt < BaseX_Int Then
                     p.Add(sp.Clone())
                 End If

@@ -84,6 +84,7 @@ Public Class SSFileReader
             ExWhere = 3
             Infoline = inp.ReadLine
             Infoline = Infoline.Trim
+            Tokens = Infoline.Split(Delim, StringSplitOptions.RemoveEmptyEntries)
             IBRR = CInt(Tokens(0))
             DEEL = CInt(Tokens(1))
             BRR1 = CInt(Tokens(2))

@@ -663,7 +663,7 @@ Public Class CrossSectionDisplay
         'Close open logfile
         If Not String.IsNullOrEmpty(logfile) Then
             ' The previous run's log is saved before the dialog, so it is written even if the user
-            ' cancels. logfile keeps its old value until a new file reads successfully.
+            ' cancels. logfile keeps its old value unless a new file fails to read.
             Try
                 copy_RichTextBox_to_LogFile()
             Catch ex As Exception
@@ -680,8 +680,9 @@ Public Class CrossSectionDisplay
 
         ClearTextDisplay() 'Remove all text from RichtextBox1.
 
-        ' If the read fails, the chart and text stay empty and the earlier log path is kept.
-        If StabilityInput.Read(OpenInputFileDialog.FileName) = False Then Exit Sub
+        ' If the read fails, the chart and text stay empty. The earlier log was saved above, so
+        ' its path is dropped, and closing does not overwrite it with the empty text.
+        If StabilityInput.Read(OpenInputFileDialog.FileName) = False Then logfile = String.Empty : tsbReloadInputFile.Enabled = False : Exit Sub
 
         InputFileNameOnly = System.IO.Path.GetFileName(OpenInputFileDialog.FileName)
 
@@ -731,6 +732,7 @@ Public Class CrossSectionDisplay
 
         ' FixProfiles runs even when the check passes. ValidInput is set only when the check
         ' passes.
+        Me.ValidInput = False
         If Analyzer.CheckProfiles() Then
             Analyzer.FixProfiles()
             UpdateGraphicsDisplay()
@@ -740,7 +742,7 @@ Public Class CrossSectionDisplay
 
         UpdateGraphicsDisplay()
         ' The profiles are drawn before the question so the user can see the problem. Answering No
-        ' leaves ValidInput as it was.
+        ' leaves ValidInput False.
         Dim result As DialogResult = MessageBox.Show("Problem Encountered with Profile Definitions. Attempt to Fix?", "Fix Profiles", MessageBoxButtons.YesNo)
         If result = DialogResult.No Then Exit Sub
         Analyzer.FixProfiles()
@@ -1264,6 +1266,7 @@ Public Class CrossSectionDisplay
         Me.TextCounter = 0
 
         Analyzer = StabilityInput.Analyzer
+        Me.ValidInput = False
         If Analyzer.CheckProfiles() Then
             Analyzer.FixProfiles()
             UpdateGraphicsDisplay()
@@ -1406,6 +1409,7 @@ Public Class CrossSectionDisplay
 
         g = CreateGraphics()
         resY = CInt(g.DpiY)
+        g.Dispose()
 
         Dim height1 As Double
         ' height1 is the chart height in inches less one: 480 px at 96 dpi gives 480/96 - 1 = 4.
@@ -1618,7 +1622,7 @@ Public Class CrossSectionDisplay
 
         ClearTextDisplay() 'Remove all text from RichtextBox1.
 
-        If StabilityInput.Read(OpenInputFileDialog.FileName) = False Then Exit Sub
+        If StabilityInput.Read(OpenInputFileDialog.FileName) = False Then logfile = String.Empty : tsbReloadInputFile.Enabled = False : Exit Sub
 
         InputFileNameOnly = System.IO.Path.GetFileName(OpenInputFileDialog.FileName)
 

@@ -204,21 +204,23 @@ Partial Class RSFileAnalysis
         '
         'cboToFile
         '
-        Me.cboToFile.DataBindings.Add(New System.Windows.Forms.Binding("Name", My.MySettings.Default, "ToFile", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.cboToFile.DataBindings.Add(New System.Windows.Forms.Binding("Text", My.MySettings.Default, "ToFile", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.cboToFile.FormattingEnabled = True
         Me.cboToFile.Location = New System.Drawing.Point(260, 125)
-        Me.cboToFile.Name = My.MySettings.Default.ToFile
+        Me.cboToFile.Name = "cboToFile"
         Me.cboToFile.Size = New System.Drawing.Size(121, 21)
         Me.cboToFile.TabIndex = 11
+        Me.cboToFile.Text = My.MySettings.Default.ToFile
         '
         'cboFromFile
         '
-        Me.cboFromFile.DataBindings.Add(New System.Windows.Forms.Binding("Name", My.MySettings.Default, "FromFile", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
+        Me.cboFromFile.DataBindings.Add(New System.Windows.Forms.Binding("Text", My.MySettings.Default, "FromFile", True, System.Windows.Forms.DataSourceUpdateMode.OnPropertyChanged))
         Me.cboFromFile.FormattingEnabled = True
         Me.cboFromFile.Location = New System.Drawing.Point(125, 125)
-        Me.cboFromFile.Name = My.MySettings.Default.FromFile
+        Me.cboFromFile.Name = "cboFromFile"
         Me.cboFromFile.Size = New System.Drawing.Size(120, 21)
         Me.cboFromFile.TabIndex = 10
+        Me.cboFromFile.Text = My.MySettings.Default.FromFile
         '
         'txtOutputFolder
         '

@@ -288,10 +288,12 @@ Public Class RSFileAnalysis
                 'Get Cross Section name
                 Dim filter As String = analyzer.TitleLine2
                 ' TitleLine2 is split on commas and spaces with empty pieces dropped. At least
-                ' three pieces are needed, since items 1 and 2 are read below.
+                ' three pieces are needed, since items 1 and 2 are read below, and item 1 must be a
+                ' station; a section without them is not analyzed.
                 AAA = filter.Split(New Char() {","c, " "c}, StringSplitOptions.RemoveEmptyEntries).Count()
                 Dim EleList(AAA) As String
                 EleList = analyzer.TitleLine2.Split(New Char() {","c, " "c}, StringSplitOptions.RemoveEmptyEntries)
+                If AAA < 3 OrElse Not IsNumeric(EleList(1).Replace("+", "")) Then MessageBox.Show("Cross Section Not Analyzed.") : Continue For
                 Dim ListLine_38 As String = EleList(1)
                 Dim FS_Max As String
                 Dim fn As String

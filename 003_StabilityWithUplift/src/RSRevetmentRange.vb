@@ -548,9 +548,11 @@ Public Class RSRevetmentRange
                 Dim dblAWStart As Double = -9999
                 Dim dblPWstart As Double = -9999
                 If Me.cbScanCurrentSingleSetAWStart.Checked Then
+                    If Not IsNumeric(txtScanCurrentAWStart.Text) Then MessageBox.Show("Please Specify AW Start") : Return
                     dblAWStart = CType(txtScanCurrentAWStart.Text, Double)
                 End If
                 If cbScanCurrentSingleSetPWStart.Checked Then
+                    If Not IsNumeric(txtScanCurrentPWStart.Text) Then MessageBox.Show("Please Specify PW Start") : Return
                     dblPWstart = CType(txtScanCurrentPWStart.Text, Double)
                 End If
 

@@ -105,6 +105,20 @@ Public Class DatabaseJobTests
         Assert.Equal("0,32 100,32 200,-18 300,-18", Xy(reader.Read(1, "2004", "B01", "1-500", "2010")))
         Assert.Equal("0,32 100,32 200,-18 300,-18", Xy(reader.Read_2(1, "2004", "B01", "1-500", "2010")))
         Assert.Equal(0, reader.Read(1, "2004", "B01", "1-500", "2011").Count)
+        ' fractional readings, and a last LIDAR point less than a foot before the first survey point
+        For Each row In {"3-000,0,40.5,-999,-999", "3-000,99.6,38.5,-999,-999", "3-000,100,-999,36.2,-999", "3-000,100.4,-999,-999,30.3", "3-000,200,-999,-999,-18.7",
+                         "3-500,50,-999,35.5,-999", "3-500,100,-999,-999,30", "3-500,150,20,-999,-999", "3-500,200,-999,-999,-18"}
+            Dim v = row.Split(","c)
+            databases.Execute("Miss", "INSERT INTO MASTER (REVETMENT_LOCATION, RANGE, DISTANCE, LIDAR, BASE, ""2010"") VALUES (?, ?, ?, ?, ?, ?)", "B01", v(0), Val(v(1)), Val(v(2)), Val(v(3)), Val(v(4)))
+        Next
+        Dim ci As New CIRangeReader(databases.ConnectionString("Miss"))
+        Assert.Equal("0,40.5 99.6,38.5 100.4,30.3 200,-18.7", Xy(reader.Read(1, "2004", "B01", "3-000", "2010")))
+        Assert.Equal("0,40.5 99.6,38.5 100.4,30.3 200,-18.7", Xy(ci.Read(1, "2004", "B01", "3-000", "2010")))
+        Assert.Equal("0,40.5 99.6,38.5 100,36.2 100.4,30.3 200,-18.7", Xy(reader.Read_2(1, "2004", "B01", "3-000", "2010")))
+        Assert.Equal("0,40.5 99.6,38.5 100,36.2 100.4,30.3 200,-18.7", Xy(ci.Read_2(1, "2004", "B01", "3-000", "2010")))
+        ' LIDAR only past the first survey point leaves the base points before it as they are
+        Assert.Equal("50,35.5 100,30 200,-18", Xy(reader.Read_2(1, "2004", "B01", "3-500", "2010")))
+        Assert.Equal("50,35.5 100,30 200,-18", Xy(ci.Read_2(1, "2004", "B01", "3-500", "2010")))
     End Sub
 
     <Fact>

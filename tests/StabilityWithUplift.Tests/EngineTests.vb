@@ -51,6 +51,11 @@ Public Class EngineTests
         Dim none = DataCopy("bank.upl")
         File.WriteAllLines(none, File.ReadAllLines(none).Select(Function(l) If(l = "2 1 2 1", "2 1 0 1", l)).Where(Function(l) l <> "0 95 250 82 9999 0" AndAlso l <> "1 1 1 1"))
         Assert.True(CriticalFactor(Analyzed(none, 1)) > low)
+        ' where the stratum below takes a higher line, the weight is balanced against that uplift
+        Dim two = DataCopy("bank.upl")
+        File.WriteAllLines(two, File.ReadAllLines(two).Select(Function(l) If(l = "2 1 2 1", "2 1 2 2", If(l = "1 1 1 1", "1 1 2 2", If(l = "0 95 250 82 9999 0", l & vbLf & "0 105 250 125 9999 0", l)))))
+        Dim fs = Analyzed(two, 0)
+        Assert.Contains(Enumerable.Range(0, fs.Distances.Count), Function(i) fs.Distances(i) > 0 AndAlso fs.Distances(i) < 100 AndAlso Math.Abs(fs.Weights(i) - fs.UpliftValues(i)) < 0.1)
     End Sub
 
     <Fact>

@@ -3,13 +3,12 @@ Imports Geotech
 ''' <summary>The Geotech calls that a caller of the library makes directly.</summary>
 Public Class LibraryCallsTests
 
-    Private Shared Function ReadSS(ByVal FileName As String) As StabilityAnalyzer
-        Dim analyzer As New StabilityAnalyzer
-        Dim reader As New SSFileReader(analyzer)
+    Private Shared Function ReadSS(ByVal FileName As String) As SSFileReader
+        Dim reader As New SSFileReader(New StabilityAnalyzer)
         Using New DialogAnswers
             Assert.True(reader.Read(FileName))
         End Using
-        Return analyzer
+        Return reader
     End Function
 
     Private Shared Function Xy(ByVal Profile As Profile) As String
@@ -33,7 +32,7 @@ Public Class LibraryCallsTests
         Dim lines = File.ReadAllLines(Path.Combine(output, "R30.SS"))
         Assert.Equal("4 250 350 1.3 1 0 0 0", lines(5))
         Assert.Equal("0 115 115 300 300 300 300 CLAY", lines(8))
-        Dim fixedAnalyzer = ReadSS(Path.Combine(output, "R30.SS"))
+        Dim fixedAnalyzer = ReadSS(Path.Combine(output, "R30.SS")).Analyzer
         Assert.Equal(4, fixedAnalyzer.NumberOfStrata)
         Assert.Equal(5, fixedAnalyzer.Profiles.Count)
         Assert.Equal(300.0, CType(CType(fixedAnalyzer.Strata(2), Stratum).SoilProps(0), SoilProperties).CohesionAtCenter)
@@ -44,11 +43,20 @@ Public Class LibraryCallsTests
 
     <Fact>
     Public Sub SPMFileWriterWritesAFileThatReadsBackTheSame()
-        Dim original = ReadSS(DataFile("ss/R20.SS"))
+        Dim original = ReadSS(DataFile("ss/R20.SS")).Analyzer
         Dim written = Path.Combine(Path.GetDirectoryName(DataCopy("ss/R20.SS")), "written.SS")
-        Dim writer As New SPMFileWriter
-        Assert.True(writer.Write(original, written))
-        Dim back = ReadSS(written)
+        Dim writer As New SPMFileWriter With {.IBRR = 1, .DEEL = 5, .BRR1 = 2}
+        ' written where the culture's decimal separator is a comma
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(writer.Write(original, written))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+        Dim reader = ReadSS(written)
+        Assert.Equal({1, 5, 2}, {reader.IBRR, reader.DEEL, reader.BRR1})
+        Dim back = reader.Analyzer
         Assert.Equal(original.Borings.Cast(Of Double), back.Borings.Cast(Of Double))
         ' the profiles keep the 200 offset that the writer adds
         back.OffsetProfiles(-200)
@@ -63,6 +71,16 @@ Public Class LibraryCallsTests
                 Assert.Equal({pa.UnitWtAtCenter, pa.CohesionAtCenter, pa.CohesionAtBottom, pa.CohesionAtTop}, {pb.UnitWtAtCenter, pb.CohesionAtCenter, pb.CohesionAtBottom, pb.CohesionAtTop})
             Next
         Next
+    End Sub
+
+    <Fact>
+    Public Sub ReducePointsDropsThePointBetweenTwoInLine()
+        ' the first three lie in a line, though rounding makes Heron's product for them negative
+        Dim profile As New Profile
+        For Each p In {New SurfacePoint(58.6, 68.3, 0), New SurfacePoint(61.7, 71.8, 0), New SurfacePoint(67.9, 78.8, 0), New SurfacePoint(80, 60, 0)}
+            profile.Add(p)
+        Next
+        Assert.Equal("58.6,68.3 67.9,78.8 80,60", Xy(Calc.ReducePoints(profile, 3)))
     End Sub
 
     <Fact>

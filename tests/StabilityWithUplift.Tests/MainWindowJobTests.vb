@@ -43,10 +43,16 @@ Public Class MainWindowJobTests
         File.WriteAllLines(bad, File.ReadAllLines(good).Select(Function(l) If(l.StartsWith("30 120"), "30 120", l)))
         Using form = NewWindow()
             OpenWith(form, form.OpenToolStripMenuItem, good)
+            Key(form, Keys.N)
             Dim messages = OpenWith(form, form.OpenToolStripMenuItem, bad)
             Assert.Equal({"Input file error on line: 8"}, messages)
             Assert.Equal(good, Analyzer(form).InputFileName)
+            form.Close()
         End Using
+        ' the good file's log, saved as the bad one was chosen, is kept when the window closes
+        Dim saved As New RichTextBox
+        saved.LoadFile(Path.ChangeExtension(good, Nothing) & "_log.rtf")
+        Assert.Contains("STR   1   EL.   84.0   NO   1", saved.Lines)
     End Sub
 
     <Fact>
@@ -59,6 +65,15 @@ Public Class MainWindowJobTests
             Assert.True(Analyzer(form).CheckProfiles())
             ' the crossing profile is cut where it meets the surface
             Assert.Equal({"0,85", "137.5,85", "150,80", "250,80"}, Analyzer(form).Profiles(1).Cast(Of Point).Select(Function(p) p.X & "," & p.Y))
+        End Using
+        ' after a good file, one whose fix the user declines is not analyzed by N
+        Using form = NewWindow()
+            OpenWith(form, form.OpenToolStripMenuItem, DataCopy("bank.upl"))
+            OpenWith(form, form.OpenToolStripMenuItem, DataCopy("crossing.upl"), DialogAnswers.Press("No"))
+            For i = 1 To 3
+                Key(form, Keys.N)
+            Next
+            Assert.DoesNotContain("Last Failure Surface.", TextLines(form))
         End Using
     End Sub
 

@@ -35,7 +35,7 @@ Friend Class TestDatabases
             Execute("CI", "INSERT INTO END_POINTS (RIVER_CODE, YEAR, REVET_LOCATION, RANGE, SEQ_ID, STATION) VALUES (?, ?, ?, ?, ?, ?)", 1, 2004, v(0), v(1), CInt(v(2)), v(3))
         Next
         For Each index In {"MRRLIMIT,1,BOHEMIA,B01,1-000,1-500,10,11,BANK1.SS", "MRRLIMIT,1,BOHEMIA,B01,2-000,2-000,12,12,BANK2.SS",
-                           "OTHLIMIT,0,OTHER BANK,OTH,U-300,U-200,0,0,BANK1.SS", "OTHLIMIT,0,OTHER BANK,OTH,U-150,U-100,0,0,BANK2.SS"}
+                           "OTHLIMIT,0,OTHER BANK,OTH,U-300,U-200,0,0,BANK1.SS", "OTHLIMIT,0,OTHER BANK,OTH,U-150,U-90,0,0,BANK2.SS"}
             Dim v = index.Split(","c)
             Execute("Geotech", "INSERT INTO RANGE_INDEX VALUES (?,?,?,?,?,?,?,?,?,?)", v(0), CInt(v(1)), v(2), v(3), "BANK", v(4), v(5), CInt(v(6)), CInt(v(7)), v(8))
         Next

@@ -85,6 +85,29 @@ Public Class UplFilesScanTests
         Assert.Equal({"You must enter an output folder."}, Scan(input, Path.Combine(input, "none"), "R20", "R30", False))
         Assert.Equal({"You must enter a from file."}, Scan(input, input, "", "R30", False))
         Assert.Equal({"You must enter a to file."}, Scan(input, input, "R20", "", False))
+        ' a section whose title gives no station, or no number for it, is left out
+        For Each name In {"R20", "R30"}
+            Dim file = Path.Combine(input, name & ".upl")
+            IO.File.WriteAllLines(file, IO.File.ReadAllLines(file).Select(Function(l) If(l = "STATION 20+00 R20", "R20", If(l = "STATION 30+00 R30", "STATION 30+XX R30", l))))
+        Next
+        Dim output = Path.Combine(input, "out")
+        Directory.CreateDirectory(output)
+        Assert.Equal({"Cross Section Not Analyzed.", "Cross Section Not Analyzed.", "Processing Complete"}, Scan(input, output, "R20", "R40", False))
+        Assert.Equal(4, IO.File.ReadAllLines(Path.Combine(output, "SF-UPLL.txt")).Length)
+    End Sub
+
+    <Fact>
+    Public Sub APassiveWedgeHeavierThanTheActiveOneIsNotTheLeastFactor()
+        Dim input = UplFolder()
+        Dim output = Path.Combine(input, "out")
+        Directory.CreateDirectory(output)
+        ' the ground rises again at the far end, above the active side
+        Dim r10 = Path.Combine(input, "R10.upl")
+        File.WriteAllText(r10, File.ReadAllText(r10).Replace("150 75 250 75", "150 75 240 75 250 100.5"))
+        Scan(input, output, "R10", "R10", False)
+        Dim fields = File.ReadAllLines(Path.Combine(output, "SF-UPLL.txt"))(3).Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.InRange(CDbl(fields(2)), 0.01, 100)
+        Assert.All(File.ReadAllLines(Path.Combine(output, "R10.OUT")).Where(Function(l) l.Contains("MIN FS =")), Sub(l) Assert.True(CDbl(l.Substring(l.IndexOf("=") + 1)) > 0, l))
     End Sub
 
 End Class
