@@ -192,7 +192,7 @@ Public Class SSFileFixer
                 ' both the center and bottom slots is written before the original line.
                 If StartAngle > 0 And (SoilProps.CohesionAtBottom <> SoilProps.CohesionAtCenter Or SoilProps1.CohesionAtBottom <> SoilProps1.CohesionAtCenter) Then
                     LastLineWriterIndex.Add(RowCtr)
-                    Infoline = String.Format("{0} {1} {2} {3} {4} {5} {6} {7}", Stratum.SoilFrictionAngle, SoilProps.UnitWtAtCenter, SoilProps1.UnitWtAtCenter, SoilProps.CohesionAtTop, SoilProps1.CohesionAtTop, SoilProps.CohesionAtTop, SoilProps1.CohesionAtTop, Stratum.SoilNote)
+                    Infoline = String.Format(Globalization.CultureInfo.InvariantCulture, "{0} {1} {2} {3} {4} {5} {6} {7}", Stratum.SoilFrictionAngle, SoilProps.UnitWtAtCenter, SoilProps1.UnitWtAtCenter, SoilProps.CohesionAtTop, SoilProps1.CohesionAtTop, SoilProps.CohesionAtTop, SoilProps1.CohesionAtTop, Stratum.SoilNote)
                     outfile.WriteLine(Infoline)
                     RowCtr = RowCtr + 1
                     ' The inserted row counts toward the 15-row cap, so the original line can be

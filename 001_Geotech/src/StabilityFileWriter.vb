@@ -37,6 +37,9 @@ Public Class StabilityFileWriter
         Dim ex As System.Exception
         Dim msg As String
         Dim BufLine As Integer
+        ' Numbers are written with a decimal point whatever the machine's culture, as Read splits
+        ' pairs on commas.
+        Dim Invariant As IFormatProvider = Globalization.CultureInfo.InvariantCulture
 
         Try
             ' BufLine tracks the output line being written, for the error message only.
@@ -45,7 +48,7 @@ Public Class StabilityFileWriter
             BufLine = 2
             OutputStream.WriteLine(Analyzer.TitleLine2)
             BufLine = 3
-            OutputStream.WriteLine(String.Format("{0} {1} {2} {3} {4} {5}", Analyzer.HorizontalPlotScaleIncrement, Analyzer.VerticalPlotScaleIncrement, Analyzer.PlotSize, _
+            OutputStream.WriteLine(String.Format(Invariant, "{0} {1} {2} {3} {4} {5}", Analyzer.HorizontalPlotScaleIncrement, Analyzer.VerticalPlotScaleIncrement, Analyzer.PlotSize, _
                                                  Analyzer.HorizontalPlotScaleStart, _
                                                  Analyzer.HorizontalPlotScaleControl, Analyzer.PlotDirectionControl))
             BufLine = 4
@@ -53,19 +56,19 @@ Public Class StabilityFileWriter
             BufLine = 5
             buf = ""
             For BoringIndex = 0 To Analyzer.NumberOfBorings - 1
-                buf = buf & Analyzer.Borings(BoringIndex).ToString & " "
+                buf = buf & String.Format(Invariant, "{0} ", Analyzer.Borings(BoringIndex))
             Next
             OutputStream.WriteLine(buf.Trim)
 
             BufLine = 6
             For StratumIndex = 0 To Analyzer.NumberOfStrata - 1
                 stratum = CType(Analyzer.Strata(StratumIndex), Stratum)
-                buf = stratum.SoilFrictionAngle.ToString & " "
+                buf = stratum.SoilFrictionAngle.ToString(Invariant) & " "
                 For BoringIndex = 0 To Analyzer.NumberOfBorings - 1
                     soilProperty = CType(stratum.SoilProps(BoringIndex), SoilProperties)
                     ' Triple order per boring matches Read: unit weight, cohesion at center,
                     ' cohesion at bottom.
-                    buf = buf & String.Format("{0} {1} {2} ", soilProperty.UnitWtAtCenter, soilProperty.CohesionAtCenter, soilProperty.CohesionAtBottom)
+                    buf = buf & String.Format(Invariant, "{0} {1} {2} ", soilProperty.UnitWtAtCenter, soilProperty.CohesionAtCenter, soilProperty.CohesionAtBottom)
                 Next
                 buf = buf & stratum.SoilNote
                 OutputStream.WriteLine(buf.Trim)
@@ -84,7 +87,7 @@ Public Class StabilityFileWriter
                 ' that Read stops on.
                 For BorngIndex2 = 0 To profile.Count
                     If BorngIndex2 <> profile.Count Then
-                        buf = buf & String.Format("{0},{1} ", profile(BorngIndex2).X, profile(BorngIndex2).Y)
+                        buf = buf & String.Format(Invariant, "{0},{1} ", profile(BorngIndex2).X, profile(BorngIndex2).Y)
                     Else
                         'put in delimiter
                         buf = buf & "9999.9,0"
@@ -115,7 +118,7 @@ Public Class StabilityFileWriter
                     buf = ""
                     For BorngIndex2 = 0 To profile.Count
                         If BorngIndex2 <> profile.Count Then
-                            buf = buf & String.Format("{0},{1} ", profile(BorngIndex2).X, profile(BorngIndex2).Y)
+                            buf = buf & String.Format(Invariant, "{0},{1} ", profile(BorngIndex2).X, profile(BorngIndex2).Y)
                         Else
                             'put in delimiter
                             buf = buf & "9999.9,0"
@@ -166,7 +169,7 @@ Public Class StabilityFileWriter
                 ' Count less one, because Read places the critical distance in entry 0 in addition
                 ' to the counted locations.
                 PassiveWedgeCnt = failureSurface.PassiveWedgeLocations.Count - 1
-                OutputStream.WriteLine(String.Format("{0} {1} {2} {3} {4} {5}", _
+                OutputStream.WriteLine(String.Format(Invariant, "{0} {1} {2} {3} {4} {5}", _
                                     failureSurface.StratumToCheck, AdjustedFailureSurfaceStartDistance, failureSurface.AssumedFailureSurfaceElevation, _
                                     failureSurface.AssumedCriticalPassiveWedgeDistance, failureSurface.AssumedFailureSurfaceElevation2, PassiveWedgeCnt))
                 BufLine = BufLine + 1
@@ -175,7 +178,7 @@ Public Class StabilityFileWriter
                 WriteLength = PassiveWedgeCnt
                 If WriteLength > MAX_PASSIVE_WEDGES_PER_FAILURE_SURFACE Then WriteLength = MAX_PASSIVE_WEDGES_PER_FAILURE_SURFACE
                 For WedgeIndex = 1 To WriteLength
-                    buf = buf & failureSurface.PassiveWedgeLocations(WedgeIndex).ToString & " "
+                    buf = buf & String.Format(Invariant, "{0} ", failureSurface.PassiveWedgeLocations(WedgeIndex))
                     NumberOfSurfaceLocations = NumberOfSurfaceLocations + 1
                     ' Ten locations per line. Read takes any number of values per line.
                     If NumberOfSurfaceLocations >= MAX_PASSIVE_WEDGES_LOCATIONS_PER_LINE Then

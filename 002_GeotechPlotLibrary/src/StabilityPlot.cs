@@ -83,7 +83,7 @@ namespace GeotechPlotLibrary
             if (plotDialog.CreatePlot == false)
             {
                 plotDialog.Dispose();
-                if (MSProcess != null)
+                if (MSProcess != null && !MSProcess.HasExited)
                     MSProcess.Kill();
                 return;
             }

@@ -154,16 +154,23 @@ Public Class MainWindowJobTests
     <Fact>
     Public Sub SaveInputFileWritesAFileThatReadsBackTheSame()
         Dim input = DataCopy("bank.upl")
+        File.WriteAllText(input, File.ReadAllText(input).Replace("0 95 250 82", "0 95.5 250 82"))
         Dim saved = Path.Combine(Path.GetDirectoryName(input), "bank_New.txt")
         Using form = NewWindow()
             OpenWith(form, form.OpenToolStripMenuItem, input)
             Key(form, Keys.N)
             Key(form, Keys.Enter)
+            ' saved where the culture's decimal separator is a comma
+            Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
             Using New DialogAnswers(DialogAnswers.ChooseFile(form.SaveInputFileDialog, saved))
                 form.SaveInputFileToolStripMenuItem.PerformClick()
             End Using
+            Threading.Thread.CurrentThread.CurrentCulture = culture
             Dim reader As New StabilityFileReader
-            Assert.True(reader.Read(saved))
+            Using New DialogAnswers
+                Assert.True(reader.Read(saved))
+            End Using
             Dim a = Analyzer(form), b = reader.Analyzer
             Assert.Equal(a.TitleLine1, b.TitleLine1)
             Assert.Equal(a.Profiles.Select(Function(p) p.Count), b.Profiles.Select(Function(p) p.Count))
@@ -207,6 +214,11 @@ Public Class MainWindowJobTests
                 Assert.Equal({"Analysis must be performed before exporting to Microstation."}, answers.Messages)
             End Using
             Key(form, Keys.N)
+            ' Cancel draws nothing, whether or not MicroStation is still running
+            Using New DialogAnswers(DialogAnswers.Press("Cancel"))
+                form.MicrostationToolStripMenuItem.PerformClick()
+            End Using
+            Assert.False(File.Exists(dgn))
             Dim fields As String = Nothing
             Using answers As New DialogAnswers(Sub(f)
                                                    Dim box = Function(name As String) DialogAnswers.AllControls(f).First(Function(c) c.Name = name)
