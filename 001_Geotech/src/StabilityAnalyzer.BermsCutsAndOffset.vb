@@ -1,4 +1,3 @@
-Imports GeoTechPlotLibrary.GeoTechPlotLibrary
 Partial Public Class StabilityAnalyzer
 
     Public Function AddBerm(ByVal type As String, ByVal Elevation1 As Double, ByVal Width1 As Double, ByVal Slope1 As Double, ByVal Elevation2 As Double, ByVal Width2 As Double, ByVal Slope2 As Double, ByRef XSectionArea As Double) As Boolean

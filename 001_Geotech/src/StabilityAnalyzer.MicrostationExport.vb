@@ -1,8 +1,6 @@
 Option Infer On
 Imports GeotechPlotLibrary
 Imports GeotechPlotLibrary.StabilityPlot
-Imports GeotechPlotLibrary.GeoPlot
-Imports SurveyDrivers.MicroStation
 Partial Public Class StabilityAnalyzer
 
 #Region " Private Members "

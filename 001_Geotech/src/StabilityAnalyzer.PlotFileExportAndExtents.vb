@@ -1,8 +1,5 @@
-Imports Geotech.Geometry
 Imports System.IO
-Imports Geotech.Drawing
 Imports System.Math
-Imports Geotech.Interpolation
 Imports System.Windows.Forms
 Imports System.Collections.Concurrent
 

@@ -1,6 +1,4 @@
 Imports System.IO
-Imports Geotech.Utilities
-Imports Geotech.Plotting
 
 
 Partial Public Class StabilityAnalyzer

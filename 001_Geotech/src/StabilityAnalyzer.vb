@@ -1,5 +1,3 @@
-Imports Geotech.Utilities
-Imports Geotech.Plot
 
 Partial Public Class StabilityAnalyzer
 

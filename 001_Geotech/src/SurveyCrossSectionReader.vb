@@ -1,4 +1,3 @@
-Imports SurveyDrivers
 
 Public Class SurveyCrossSectionReader
     Dim ConnString As String
