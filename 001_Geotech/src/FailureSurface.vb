@@ -290,7 +290,7 @@ Public Class FailureSurface
     Public Function GetCrossoverPoint_0(ByVal iDist As Integer, ByRef CrossOverPoint As Point) As Boolean
         Dim V As Point
         Dim f1, f2, f3 As Double
-        Dim also1, also2, also3 As Double
+        Dim s1, s2, s3 As Double
         Dim StartPt, EndPt As Point
         StartPt = New Point(Distances.Item(iDist - 1), CalculateElevationAtDistance(Distances.Item(iDist - 1)))
         EndPt = New Point(Distances.Item(iDist), CalculateElevationAtDistance(Distances.Item(iDist)))
@@ -327,8 +327,8 @@ Public Class FailureSurface
             End If
         End If
         W1 = Analyzer.CalculateWeightAtPoint(StartPt)
-        also1 = (W1 - a1) * Math.Tan(ST1.SoilFrictionAngleR) + ST1.GetCohesionAtBottom(StartPt.X)
-        also2 = (W1 - U21) * Math.Tan(ST2.SoilFrictionAngleR) + ST2.GetCohesionAtTop(StartPt.X)
+        s1 = (W1 - a1) * Math.Tan(ST1.SoilFrictionAngleR) + ST1.GetCohesionAtBottom(StartPt.X)
+        s2 = (W1 - U21) * Math.Tan(ST2.SoilFrictionAngleR) + ST2.GetCohesionAtTop(StartPt.X)
         Dim U12, U22 As Double
         U12 = 0.0#
         U22 = 0.0#
@@ -346,11 +346,11 @@ Public Class FailureSurface
         f2 = (W2 - U22) * Math.Tan(ST2.SoilFrictionAngleR) + ST2.GetCohesionAtTop(EndPt.X)
 
 
-        If also1 >= also2 And f1 >= f2 Then
+        If s1 >= s2 And f1 >= f2 Then
             GetCrossoverPoint_0 = False
             Exit Function
 
-        ElseIf also1 <= also2 And f1 <= f2 Then
+        ElseIf s1 <= s2 And f1 <= f2 Then
             GetCrossoverPoint_0 = False
             Exit Function
 
@@ -372,9 +372,9 @@ Public Class FailureSurface
                     End If
                 End If
                 W = Analyzer.CalculateWeightAtPoint(V)
-                also3 = (W - U1) * Math.Tan(ST1.SoilFrictionAngleR) + ST1.GetCohesionAtBottom(V.X)
+                s3 = (W - U1) * Math.Tan(ST1.SoilFrictionAngleR) + ST1.GetCohesionAtBottom(V.X)
                 f3 = (W - U21) * Math.Tan(ST2.SoilFrictionAngleR) + ST2.GetCohesionAtTop(V.X)
-                If Abs(also3 - f3) < 0.1 Then
+                If Abs(s3 - f3) < 0.1 Then
                     found = True
                     CrossOverPoint = V.Clone
                     Distances.Insert(iDist, V.X)
@@ -387,27 +387,27 @@ Public Class FailureSurface
 
                     End If
                     Dim ss2 As New SoilStrength
-                    ss2.CurrentStrataStrength = also3
+                    ss2.CurrentStrataStrength = s3
                     ss2.NextStrataStrength = f3
-                    ss2.EffectiveStrength = also3
+                    ss2.EffectiveStrength = s3
                     ss2.StrengthUsedCurrent = True
                     ss2.CrossOver = True
                     EffectiveStrengths.Insert(iDist, ss2)
 
                     Exit Do
                 End If
-                If (also1 > also2 And also3 > f3) Or (also1 < also2 And also3 < f3) Then
+                If (s1 > s2 And s3 > f3) Or (s1 < s2 And s3 < f3) Then
                     StartPt = V.Clone
                     a1 = U1
                     W1 = W
-                    also1 = also3
-                    also2 = f3
+                    s1 = s3
+                    s2 = f3
 
                 Else
                     EndPt = V.Clone
                     a2 = U1
                     W2 = W
-                    f1 = also3
+                    f1 = s3
                     f2 = f3
                 End If
             Loop
@@ -602,7 +602,7 @@ Public Class FailureSurface
             ' The public OnStratumBoundary field is rewritten per point, so after this loop it
             ' reflects only the last distance.
             OnStratumBoundary = True
-            Dim AAA As Boolean = Calc.CalculateVerticalDistance(a, Analyzer.Profiles.Item(StratumToCheck), Distance)
+            Calc.CalculateVerticalDistance(a, Analyzer.Profiles.Item(StratumToCheck), Distance)
             Distance = Math.Abs(Distance)
             If Distance >= 0.1 Then
                 OnStratumBoundary = False
@@ -724,7 +724,7 @@ Public Class FailureSurface
         Dim i As Integer
         Dim j As Integer
         Dim k As Integer
-        Dim ima As Double
+        Dim EntryAngle As Double
         Dim temppt As New SurfacePoint
         Dim pl As New Polyline
         temppt.X = Dist
@@ -736,9 +736,9 @@ Public Class FailureSurface
             For j = i To 0 Step -1
                 ' The active entry angle is 135° − φ/2. For φ = 30° that is 120°. The φ of stratum
                 ' i is used for every profile j tried in this inner loop.
-                ima = (135.0# - Analyzer.Strata.Item(i).SoilFrictionAngle / 2.0#) * DegreesToRadians
+                EntryAngle = (135.0# - Analyzer.Strata.Item(i).SoilFrictionAngle / 2.0#) * DegreesToRadians
                 Dim temppt2 As New SurfacePoint
-                Dim x As Boolean = Calc.GetSurfaceIntersectionPoint(ima, temppt, CType(Analyzer.Profiles.Item(j), Polyline), k, temppt2)
+                Dim x As Boolean = Calc.GetSurfaceIntersectionPoint(EntryAngle, temppt, CType(Analyzer.Profiles.Item(j), Polyline), k, temppt2)
                 If x = True Then 'Reached the failure surface
                     temppt = temppt2.Clone
                     temppt.ProfileID = j
@@ -760,7 +760,7 @@ Public Class FailureSurface
         End If
     End Function
     Public Function CreatePassiveWedgeSurface(ByVal Dist As Double, ByVal Elev As Double) As Integer
-        Dim ima As Double
+        Dim EntryAngle As Double
         Dim k As Integer
         Try
             ' Passive wedges beyond where the failure line meets the ground are rejected.
@@ -785,14 +785,14 @@ Public Class FailureSurface
                 Do While (l1 >= 0)
 
                     'Calculate entrance angle
-                    ima = (45.0# - Analyzer.Strata.Item(k1).SoilFrictionAngle / 2.0#) * DegreesToRadians
+                    EntryAngle = (45.0# - Analyzer.Strata.Item(k1).SoilFrictionAngle / 2.0#) * DegreesToRadians
                     Dim tempPoint2 As New SurfacePoint()
                     Dim x1 As Boolean
                     Dim Polyline1 As Polyline
                     ' Works on a reversed clone so the shared profile is left unchanged.
                     Polyline1 = CType(Analyzer.Profiles.Item(l1), Polyline).Clone
                     Polyline1.Reverse()
-                    x1 = Calc.GetSurfaceIntersectionPoint(ima, temppt, Polyline1, k, tempPoint2)
+                    x1 = Calc.GetSurfaceIntersectionPoint(EntryAngle, temppt, Polyline1, k, tempPoint2)
                     If x1 = True Then 'Reached the failure surface
                         temppt = tempPoint2.Clone
                         temppt.ProfileID = l1

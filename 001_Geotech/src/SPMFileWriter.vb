@@ -91,8 +91,6 @@ Public Class SPMFileWriter
 
             Dim nPt As Integer
 
-            Dim Doit As Boolean
-            Doit = False
 
 
             ' Strata 0 to 3 are cut down to 69 points and written four X Y pairs per line with two
@@ -140,7 +138,6 @@ Public Class SPMFileWriter
 
             ' Do first passive wedge stratum
 
-            Doit = False
 
 
             ' Strata 4 to 12 are cut down to 14 points and written as comma-joined pairs without
@@ -178,7 +175,6 @@ Public Class SPMFileWriter
             ' Do second passive wedge stratum
 
 
-            Doit = False
 
 
             ' Strata 13 to 15 are cut down to 3 points each.

@@ -349,7 +349,7 @@ Partial Public Class StabilityAnalyzer
         Dim b As Double
         Dim BeginingOfCut As SurfacePoint
         Dim cutOfBerm As SurfacePoint
-        Dim newstuff As Boolean
+        Dim CutInserted As Boolean
         Dim inverseLocationPoint As SurfacePoint
         Dim LineToInverse As SurfacePoint
         Dim theLine As Polyline
@@ -399,9 +399,8 @@ Partial Public Class StabilityAnalyzer
         '
         'Remove the appropriate section from the profile
         '
-        newstuff = False
+        CutInserted = False
         NewProfile = New Profile
-        newstuff = False
         For i = 0 To _profile.Count - 1
             ' Points left of where the face meets the ground are kept. The three cut points go in
             ' before the first point at or beyond it, and points are kept only right of the cut
@@ -411,8 +410,8 @@ Partial Public Class StabilityAnalyzer
                 nsp = _profile(i).Copy
                 NewProfile.Add(nsp)
             Else
-                If newstuff = False Then
-                    newstuff = True
+                If CutInserted = False Then
+                    CutInserted = True
                     NewProfile.Add(cutOfBerm)
                     NewProfile.Add(BeginingOfBerm)
                     NewProfile.Add(BeginingOfCut)

@@ -15,7 +15,7 @@ Partial Public Class StabilityAnalyzer
 #Region "Export To Microstation"
 	Public Function ExportToMicrostation() As Boolean
 
-		Dim StrataManager As Integer
+		Dim RecordType As Integer
 		Dim Color As Integer
 		Dim Level As Integer
 
@@ -90,10 +90,10 @@ Partial Public Class StabilityAnalyzer
 
 		' Write inteceptor profiles (6.15.92B)
 		' Write inteceptor profiles  (11/06/00)
-		StrataManager = 97
+		RecordType = 97
 		numStrata = Profiles.Count
 		For i = 0 To numStrata - 1
-			Record.Add(StrataManager)
+			Record.Add(RecordType)
 			Color = 3
 			Level = 0
 			Record.Add(Color)
@@ -119,10 +119,10 @@ Partial Public Class StabilityAnalyzer
 		Next i
 
 		' Write piezometric profiles
-		StrataManager = 95
+		RecordType = 95
 		numPiezoSets = PiezometricProfiles.Count
 		For i = 0 To numPiezoSets - 1
-			Record.Add(StrataManager)
+			Record.Add(RecordType)
 			Color = 7
 			Level = 2
 			Record.Add(Color)
@@ -145,7 +145,7 @@ Partial Public Class StabilityAnalyzer
 
 		' Write Failure Surfaces
 #Region " Write Failure Surfaces "
-		StrataManager = 90
+		RecordType = 90
 		' Surfaces that were not analyzed add no records here or in the later passes.
 		surface = GetNumberOfFailureSurfaces()
 		For surfaceIndex = 0 To surface - 1
@@ -155,7 +155,7 @@ Partial Public Class StabilityAnalyzer
 				Color = 3
 				Level = 1
 
-				Record.Add(StrataManager)
+				Record.Add(RecordType)
 				Record.Add(Color)
 				Record.Add(Level)
 
@@ -178,7 +178,7 @@ Partial Public Class StabilityAnalyzer
 					' Every passive wedge except the critical one is written, all at level 2.
 					If (i <> FS.CriticalPassiveWedge) Then
 
-						Record.Add(StrataManager)
+						Record.Add(RecordType)
 						Record.Add(Color)
 						Record.Add(Level)
 						For j = 0 To FS.GetNumberOfSurfacePoints(i) - 1
@@ -194,7 +194,7 @@ Partial Public Class StabilityAnalyzer
 #End Region
 
 		' Write Effective Stresses
-		StrataManager = 85
+		RecordType = 85
 		surface = GetNumberOfFailureSurfaces()
 		For surfaceIndex = 0 To surface - 1
 			FS = CType(FailureSurfaces(surfaceIndex), FailureSurface)
@@ -233,7 +233,7 @@ Partial Public Class StabilityAnalyzer
 							passiveNeg = True
 						End If
 
-						Record.Add(StrataManager)
+						Record.Add(RecordType)
 						Record.Add(Color)
 						Record.Add(Level)
 						Record.Add(Station)
@@ -256,10 +256,10 @@ Partial Public Class StabilityAnalyzer
 		Next
 
 		' Write strata numbers in wedge
-		StrataManager = 88
+		RecordType = 88
 		Color = 3
 		Level = 0
-		Record.Add(StrataManager)
+		Record.Add(RecordType)
 		Record.Add(Color)
 		Record.Add(Level)
 		Record.Add(A)
@@ -276,7 +276,7 @@ Partial Public Class StabilityAnalyzer
 		' Write stratum type labels withing strata
 		' 8.5.95 replace with VBA script.
 		'-------------------------------------
-		StrataManager = 87
+		RecordType = 87
 		Color = 3
 		Level = 0
 		For bSet = 0 To NumberOfBorings - 1
@@ -308,7 +308,7 @@ Partial Public Class StabilityAnalyzer
 							' Measured up from strataPoint.Y: crossings at 20 and 10 put this
 							' label at 15, and the one at /5 below at 12.
 							midpoint = strataPoint.Y + StrataThickness / 2
-							Record.Add(StrataManager)
+							Record.Add(RecordType)
 							Record.Add(Color)
 							Record.Add(Level)
 							Record.Add(BoringX)
@@ -337,10 +337,10 @@ Partial Public Class StabilityAnalyzer
 		Next bSet
 
 		' 12.02.91B: Update Plotting technology
-		StrataManager = 82
+		RecordType = 82
 		Color = 0 ' Black
 		Level = 0
-		Record.Add(StrataManager)
+		Record.Add(RecordType)
 		Record.Add(Color)
 		Record.Add(Level)
 		Record.Add(0.0)
@@ -352,9 +352,9 @@ Partial Public Class StabilityAnalyzer
 
 		' 12.02.91B Add strata properties to VBA script
 
-		StrataManager = 98
+		RecordType = 98
 		For stratIndex = 0 To NumberOfStrata - 1
-			Record.Add(StrataManager)
+			Record.Add(RecordType)
 			Record.Add(1)
 			Record.Add(" ")
 			numCalcs = Double.Parse(stratIndex + 1)
@@ -380,8 +380,8 @@ Partial Public Class StabilityAnalyzer
 		Next stratIndex
 
 		' Add critical stationing and elevation 
-		StrataManager = 89
-		Record.Add(StrataManager)
+		RecordType = 89
+		Record.Add(RecordType)
 		Record.Add(1)
 		Record.Add(0.0)
 		Record.Add(0.0)
@@ -402,13 +402,13 @@ Partial Public Class StabilityAnalyzer
 				For iCalc = 0 To FS.PassiveWedgeSurfaces.Count - 1
 					If iCalc <> FS.CriticalPassiveWedge Then
 						' Each 79 record is preceded by its own single-item 81 record.
-						StrataManager = 81
-						Record.Add(StrataManager)
+						RecordType = 81
+						Record.Add(RecordType)
 						PlotRecords.Add(Record.Clone)
 						Record.Clear()
 
-						StrataManager = 79
-						Record.Add(StrataManager)
+						RecordType = 79
+						Record.Add(RecordType)
 						' Distinctive Failure Surface. Passed via Valuve.
 						Record.Add(surface + 1)
 						jndex = jndex + 1
@@ -436,10 +436,10 @@ Partial Public Class StabilityAnalyzer
 		'***  Add label record
 		'****
 
-		StrataManager = 93
+		RecordType = 93
 		Level = 0
 
-		Record.Add(StrataManager)
+		Record.Add(RecordType)
 		Record.Add(3)
 		Record.Add(0)
 		' LRY comes before ULY here and in the 92, 91 and 96 records, matching the order GetExtent
@@ -453,10 +453,10 @@ Partial Public Class StabilityAnalyzer
 		Record.Clear()
 
 
-		StrataManager = 92
+		RecordType = 92
 		Level = 0
 
-		Record.Add(StrataManager)
+		Record.Add(RecordType)
 		Record.Add(3)
 		Record.Add(0)
 		Record.Add(LRY)
@@ -467,10 +467,10 @@ Partial Public Class StabilityAnalyzer
 		PlotRecords.Add(Record.Clone)
 		Record.Clear()
 
-		StrataManager = 91
+		RecordType = 91
 		Level = 0
 
-		Record.Add(StrataManager)
+		Record.Add(RecordType)
 		Record.Add(3)
 		Record.Add(0)
 		Record.Add(LRY)
@@ -482,26 +482,26 @@ Partial Public Class StabilityAnalyzer
 		Record.Clear()
 
 
-		StrataManager = 103
+		RecordType = 103
 
-		Record.Add(StrataManager)
+		Record.Add(RecordType)
 		Record.Add(3)
 		Record.Add(TitleLine1)
 		PlotRecords.Add(Record.Clone)
 		Record.Clear()
 
-		StrataManager = 104
+		RecordType = 104
 
-		Record.Add(StrataManager)
+		Record.Add(RecordType)
 		Record.Add(3)
 		Record.Add(TitleLine2)
 		PlotRecords.Add(Record.Clone)
 		Record.Clear()
 
-		StrataManager = 96
+		RecordType = 96
 		Level = 0
 
-		Record.Add(StrataManager)
+		Record.Add(RecordType)
 		Record.Add(3)
 		Record.Add(Level)
 		Record.Add(LRY)

@@ -126,7 +126,7 @@ NextIteration:
         'Plot the cross-over points for each sliding surface
         Dim NumberOfCrossOverPoints As Integer
         Dim VectorSize As Integer
-        Dim DirlbVector As Integer
+        Dim iVector As Integer
         Dim ActiveWedgeIndex As Integer
         Dim PassiveWedgeIndex As Integer
         Dim xLeftPointOfCurrentSurface As Double
@@ -167,26 +167,26 @@ NextEvaluatedFailureSurface:
 
         'Fill the unused elements of the vector with data that will appear as blank 
         'crossover points on the output of this program
-        For DirlbVector = 0 To VectorSize - 2 Step 2
-            VectorArray(DirlbVector) = 0
-            VectorArray(DirlbVector + 1) = 90000000
+        For iVector = 0 To VectorSize - 2 Step 2
+            VectorArray(iVector) = 0
+            VectorArray(iVector + 1) = 90000000
         Next
 
         'Put the X and Y coordinates of the cross-over points 
-        'into the DirlbVector vector
-        For DirlbVector = 0 To NumberOfCrossOverPoints - 1
+        'into the iVector vector
+        For iVector = 0 To NumberOfCrossOverPoints - 1
 
             ' Because both the count and the placeholder pairs are even, each real pair overwrites
             ' a whole placeholder pair.
-            VectorArray(DirlbVector) = CDbl(ArrayList1.Item(DirlbVector))
+            VectorArray(iVector) = CDbl(ArrayList1.Item(iVector))
         Next
 
         Dim m As Integer = 0
         ' Seven values go on each line, so a multiple of 14 fills whole pairs of lines. The extra
         ' element created by ReDim is never written.
-        For DirlbVector = 0 To VectorSize - 1
+        For iVector = 0 To VectorSize - 1
             m = m + 1
-            DatSW.Write("{0,11:F2}", VectorArray(DirlbVector))
+            DatSW.Write("{0,11:F2}", VectorArray(iVector))
             If m >= 7 Then
                 DatSW.WriteLine()
                 m = 0
