@@ -271,9 +271,9 @@ Public Class FailureSurface
         Dim W As Double
         If Analyzer.ConsiderUplift = True Then
             Dim pft1, pft2 As Profile
-            pft1 = CType(Analyzer.PiezometricProfiles.Item(ST1.SelectorPair(1) - 1), Profile)
+            pft1 = Analyzer.PiezometricProfiles.Item(ST1.SelectorPair(1) - 1)
             U1 = Analyzer.CalculateUpliftAtPoint(Pt, pft1)
-            pft2 = CType(Analyzer.PiezometricProfiles.Item(ST2.SelectorPair(0) - 1), Profile)
+            pft2 = Analyzer.PiezometricProfiles.Item(ST2.SelectorPair(0) - 1)
             U2 = Analyzer.CalculateUpliftAtPoint(Pt, pft2)
             'Uplift is the maximum uplift value
             If U1 > U2 Then
