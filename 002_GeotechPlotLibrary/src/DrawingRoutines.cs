@@ -931,7 +931,7 @@ namespace GeotechPlotLibrary
             return StabilityPlot.MSApp.Matrix3dFromAxisAndRotationAngle(2, dRadians);
         }
 
-        static Matrix3d IdentitryMatrix()
+        static Matrix3d IdentityMatrix()
         {
             return StabilityPlot.MSApp.Matrix3dIdentity();
         }
@@ -1128,7 +1128,7 @@ namespace GeotechPlotLibrary
         static void WriteCircle(double dX, double dY, double dRadius)
         {
             Point3d OriginFor = PointXY(dX + g_dOriginX, dY + g_dOriginY - dRadius);
-            Matrix3d Rotation = IdentitryMatrix();
+            Matrix3d Rotation = IdentityMatrix();
             EllipseElement circleElem = StabilityPlot.MSApp.CreateEllipseElement2(null, ref OriginFor, dRadius, dRadius, ref Rotation, MsdFillMode.msdFillModeNotFilled);
 
             circleElem.Color = 3;
@@ -2107,8 +2107,7 @@ namespace GeotechPlotLibrary
                     if (iMPLOT == 1)
                     {
                         // plot x offset values negative
-                        double dTemx = -2.0 * gamma;
-                        gamma = gamma + dTemx;
+                        gamma = -gamma;
                     }
 
                     if (IncludeSoilPropertiesInStrata)
@@ -2130,25 +2129,25 @@ namespace GeotechPlotLibrary
                     // BOX WITH ZIG ZAG LINES
                     COLOR = 3;
                     LEVEL = 23;
-                    double fhooo = dX[0] + 0.75 * SMX;
-                    double foo = dY[0] + 0.25 * SMX + 0.015;
-                    WriteLineOrMove(fhooo + 3.44, foo + 0.1, 3);
-                    WriteSolidLine(fhooo + 2.44, foo + 1.42);
-                    WriteSolidLine(fhooo + 1.00, foo + 1.42);
-                    WriteSolidLine(fhooo + 0.00, foo + 0.10);
-                    WriteSolidLine(fhooo + 1.00, foo - 1.22);
-                    WriteSolidLine(fhooo + 2.44, foo - 1.22);
-                    WriteSolidLine(fhooo + 3.44, foo + 0.10);
+                    double boxX = dX[0] + 0.75 * SMX;
+                    double boxY = dY[0] + 0.25 * SMX + 0.015;
+                    WriteLineOrMove(boxX + 3.44, boxY + 0.1, 3);
+                    WriteSolidLine(boxX + 2.44, boxY + 1.42);
+                    WriteSolidLine(boxX + 1.00, boxY + 1.42);
+                    WriteSolidLine(boxX + 0.00, boxY + 0.10);
+                    WriteSolidLine(boxX + 1.00, boxY - 1.22);
+                    WriteSolidLine(boxX + 2.44, boxY - 1.22);
+                    WriteSolidLine(boxX + 3.44, boxY + 0.10);
                     BuildLineFromList();
                     g_linePtArray.Clear();
                     
                     LEVEL = 3;
                     COLOR = 2;
                     g_TextJustification = MsdTextJustification.msdTextJustificationCenterCenter;
-                    double FOX = dY[0] + 0.25 * SMX + 0.030;
+                    double numberY = dY[0] + 0.25 * SMX + 0.030;
 
                     // stratum number
-                    WriteInteger(fhooo + 1.700, FOX, 1.28, iPen[1], 0);
+                    WriteInteger(boxX + 1.700, numberY, 1.28, iPen[1], 0);
 
                     g_TextJustification = MsdTextJustification.msdTextJustificationLeftCenter;
 
