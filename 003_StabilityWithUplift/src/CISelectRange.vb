@@ -204,11 +204,11 @@ Public Class CISelectRange
 
             While reader.Read
                 Dim upperRangeSeqId As Long = reader("UPPER_RANGE_SEQ_ID")
-                Dim lowerQangeSeqId As Long = reader("LOWER_RANGE_SEQ_ID")
+                Dim lowerRangeSeqId As Long = reader("LOWER_RANGE_SEQ_ID")
                 ' Rows come in UPPER_RANGE_SEQ_ID order and later matches overwrite earlier ones,
                 ' so when bounds overlap, the file with the highest upper seq id that still
                 ' contains the range wins. Both bounds are inclusive.
-                If rangeSeqId >= upperRangeSeqId And rangeSeqId <= lowerQangeSeqId Then
+                If rangeSeqId >= upperRangeSeqId And rangeSeqId <= lowerRangeSeqId Then
                     ssFileName = reader("FILE_NAME")
                 End If
             End While

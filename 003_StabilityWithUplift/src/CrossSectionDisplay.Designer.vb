@@ -34,7 +34,7 @@ Partial Class CrossSectionDisplay
         Me.CIDatabaseToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.IBBISSToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.LMN830ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
-        Me.TESTToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
+        Me.RunFS004InParallelToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.OffsetToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
         Me.ToolStripSeparator1 = New System.Windows.Forms.ToolStripSeparator
         Me.SaveOutputFileToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem
@@ -132,7 +132,7 @@ Partial Class CrossSectionDisplay
         '
         'FileToolStripMenuItem
         '
-        Me.FileToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.OpenToolStripMenuItem, Me.NewToolStripMenuItem, Me.TESTToolStripMenuItem, Me.OffsetToolStripMenuItem, Me.ToolStripSeparator1, Me.SaveOutputFileToolStripMenuItem, Me.SaveInputFileToolStripMenuItem, Me.ToolStripSeparator2, Me.PrintToolStripMenuItem, Me.PrintPreviewToolStripMenuItem, Me.PrintSetupToolStripMenuItem, Me.ToolStripSeparator4, Me.ExportToolStripMenuItem, Me.ToolStripSeparator3, Me.ExitToolStripMenuItem})
+        Me.FileToolStripMenuItem.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.OpenToolStripMenuItem, Me.NewToolStripMenuItem, Me.RunFS004InParallelToolStripMenuItem, Me.OffsetToolStripMenuItem, Me.ToolStripSeparator1, Me.SaveOutputFileToolStripMenuItem, Me.SaveInputFileToolStripMenuItem, Me.ToolStripSeparator2, Me.PrintToolStripMenuItem, Me.PrintPreviewToolStripMenuItem, Me.PrintSetupToolStripMenuItem, Me.ToolStripSeparator4, Me.ExportToolStripMenuItem, Me.ToolStripSeparator3, Me.ExitToolStripMenuItem})
         Me.FileToolStripMenuItem.Name = "FileToolStripMenuItem"
         Me.FileToolStripMenuItem.Size = New System.Drawing.Size(37, 20)
         Me.FileToolStripMenuItem.Text = "File"
@@ -168,11 +168,11 @@ Partial Class CrossSectionDisplay
         Me.LMN830ToolStripMenuItem.Size = New System.Drawing.Size(136, 22)
         Me.LMN830ToolStripMenuItem.Text = "LMN830"
         '
-        'TESTToolStripMenuItem
+        'RunFS004InParallelToolStripMenuItem
         '
-        Me.TESTToolStripMenuItem.Name = "TESTToolStripMenuItem"
-        Me.TESTToolStripMenuItem.Size = New System.Drawing.Size(182, 22)
-        Me.TESTToolStripMenuItem.Text = "Run FS004 in Parallel"
+        Me.RunFS004InParallelToolStripMenuItem.Name = "RunFS004InParallelToolStripMenuItem"
+        Me.RunFS004InParallelToolStripMenuItem.Size = New System.Drawing.Size(182, 22)
+        Me.RunFS004InParallelToolStripMenuItem.Text = "Run FS004 in Parallel"
         '
         'OffsetToolStripMenuItem
         '
@@ -640,7 +640,7 @@ Partial Class CrossSectionDisplay
     Friend WithEvents tsbResetGraphics As System.Windows.Forms.ToolStripButton
     Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
     Friend WithEvents SaveInputFileDialog As System.Windows.Forms.SaveFileDialog
-    Friend WithEvents TESTToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RunFS004InParallelToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents UserGuideToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
 
     Friend WithEvents NewToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

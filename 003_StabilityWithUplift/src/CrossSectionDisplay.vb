@@ -848,7 +848,7 @@ Public Class CrossSectionDisplay
     ''' handler runs the external FS004 program under a DOS emulator on the same input, then opens
     ''' a comparer on that output and this program's report.
     ''' </summary>
-    Private Sub TESTToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TESTToolStripMenuItem.Click
+    Private Sub RunFS004InParallelToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles RunFS004InParallelToolStripMenuItem.Click
         Dim comparisonprogname, pathstring, pathtodos, comparisonparms, pathroot As String
         Dim oldoutputfile As String
         Dim newoutputfile, newpltfile As String
@@ -924,42 +924,42 @@ Public Class CrossSectionDisplay
         Analyzer.GenerateReport()
         Analyzer.WriteReport()
 
-        Dim config_is_t As IO.StreamWriter
+        Dim configFile As IO.StreamWriter
 
         Try
-            config_is_t = New StreamWriter(tmpconfigfilename, False)
-            config_is_t.WriteLine("[autoexec]")
-            config_is_t.WriteLine("mount G G:\")
-            config_is_t.WriteLine("mount C C:\")
-            config_is_t.WriteLine("mount D D:\")
-            config_is_t.WriteLine("mount E E:\")
-            config_is_t.WriteLine("mount F F:\")
-            config_is_t.WriteLine("mount H H:\")
-            config_is_t.WriteLine("mount I I:\")
-            config_is_t.WriteLine("mount J J:\")
-            config_is_t.WriteLine("mount K K:\")
-            config_is_t.WriteLine("mount L L:\")
-            config_is_t.WriteLine("mount M M:\")
-            config_is_t.WriteLine("mount N N:\")
-            config_is_t.WriteLine("mount O O:\")
-            config_is_t.WriteLine("mount P P:\")
-            config_is_t.WriteLine("mount Q Q:\")
-            config_is_t.WriteLine("mount R R:\")
-            config_is_t.WriteLine("mount S S:\")
-            config_is_t.WriteLine("mount T T:\")
-            config_is_t.WriteLine("mount U U:\")
-            config_is_t.WriteLine("mount V V:\")
-            config_is_t.WriteLine("mount W W:\")
-            config_is_t.WriteLine("mount X X:\")
-            config_is_t.WriteLine("mount Y Y:\")
-            config_is_t.WriteLine("path = z:\;G:\FOXBASE\ENGR\STABIL;d:\;")
+            configFile = New StreamWriter(tmpconfigfilename, False)
+            configFile.WriteLine("[autoexec]")
+            configFile.WriteLine("mount G G:\")
+            configFile.WriteLine("mount C C:\")
+            configFile.WriteLine("mount D D:\")
+            configFile.WriteLine("mount E E:\")
+            configFile.WriteLine("mount F F:\")
+            configFile.WriteLine("mount H H:\")
+            configFile.WriteLine("mount I I:\")
+            configFile.WriteLine("mount J J:\")
+            configFile.WriteLine("mount K K:\")
+            configFile.WriteLine("mount L L:\")
+            configFile.WriteLine("mount M M:\")
+            configFile.WriteLine("mount N N:\")
+            configFile.WriteLine("mount O O:\")
+            configFile.WriteLine("mount P P:\")
+            configFile.WriteLine("mount Q Q:\")
+            configFile.WriteLine("mount R R:\")
+            configFile.WriteLine("mount S S:\")
+            configFile.WriteLine("mount T T:\")
+            configFile.WriteLine("mount U U:\")
+            configFile.WriteLine("mount V V:\")
+            configFile.WriteLine("mount W W:\")
+            configFile.WriteLine("mount X X:\")
+            configFile.WriteLine("mount Y Y:\")
+            configFile.WriteLine("path = z:\;G:\FOXBASE\ENGR\STABIL;d:\;")
             ' pathroot goes on its own line, e.g. C:\, to switch the emulator to the input's drive
             ' before the cd.
-            config_is_t.WriteLine(pathroot)
-            config_is_t.WriteLine("cd " & shortpath)
-            config_is_t.WriteLine("FS004_CL TEMP004.TXT")
-            config_is_t.WriteLine("exit")
-            config_is_t.Close()
+            configFile.WriteLine(pathroot)
+            configFile.WriteLine("cd " & shortpath)
+            configFile.WriteLine("FS004_CL TEMP004.TXT")
+            configFile.WriteLine("exit")
+            configFile.Close()
 
             Dim p1 As New Process
             p1.StartInfo.FileName = pathstring

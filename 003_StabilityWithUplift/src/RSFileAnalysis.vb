@@ -267,7 +267,7 @@ Public Class RSFileAnalysis
         Dim MinSFList As New ArrayList
         Dim Str2 As New ArrayList
 
-        Dim AAA As Integer
+        Dim FieldCount As Integer
         ' analyze the filestoanalyze() array. This array contains the names of the .upl
         'files to be analyzed.
         '------------------------------------
@@ -290,28 +290,28 @@ Public Class RSFileAnalysis
                 ' TitleLine2 is split on commas and spaces with empty pieces dropped. At least
                 ' three pieces are needed, since items 1 and 2 are read below, and item 1 must be a
                 ' station; a section without them is not analyzed.
-                AAA = filter.Split(New Char() {","c, " "c}, StringSplitOptions.RemoveEmptyEntries).Count()
-                Dim EleList(AAA) As String
+                FieldCount = filter.Split(New Char() {","c, " "c}, StringSplitOptions.RemoveEmptyEntries).Count()
+                Dim EleList(FieldCount) As String
                 EleList = analyzer.TitleLine2.Split(New Char() {","c, " "c}, StringSplitOptions.RemoveEmptyEntries)
-                If AAA < 3 OrElse Not IsNumeric(EleList(1).Replace("+", "")) Then MessageBox.Show("Cross Section Not Analyzed.") : Continue For
-                Dim ListLine_38 As String = EleList(1)
+                If FieldCount < 3 OrElse Not IsNumeric(EleList(1).Replace("+", "")) Then MessageBox.Show("Cross Section Not Analyzed.") : Continue For
+                Dim StationText As String = EleList(1)
                 Dim FS_Max As String
                 Dim fn As String
 
 
                 ' The station is read as a number with the plus sign removed, so "12+50" becomes
                 ' 1250.
-                ListLine_38 = ListLine_38.Replace("+", "")
-                R_Station = CDbl(ListLine_38)
+                StationText = StationText.Replace("+", "")
+                R_Station = CDbl(StationText)
                 Cross_Station = Nothing
                 ' The third piece of TitleLine2 is passed on as FS_Max without conversion.
                 FS_Max = EleList(2)
                 fn = Path.GetFileNameWithoutExtension(FileName)
 
-                Dim Consolidate_1 As New RangeScanner
+                Dim FileScanner As New RangeScanner
                 ' The open summary writer is passed in, so this call writes into the same file for
                 ' every section.
-                If Consolidate_1.ScanRange_2(analyzer, 1, vs, "CODE", FS_Max, "SURVEY YEAR", ScanType,
+                If FileScanner.ScanRange_2(analyzer, 1, vs, "CODE", FS_Max, "SURVEY YEAR", ScanType,
                                            AWOffset, OutputFolderName, fn, MaxFS_Output_File,
                                            Cross_Station, CStr(R_Station)) Then
                 Else
