@@ -1508,22 +1508,22 @@ Public Class CrossSectionDisplay
 
     Private Sub MississippiRiverRevetmentsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MississippiRiverRevetmentsToolStripMenuItem1.Click
 
-        Dim SPMForm As RSRevetmentRange = New RSRevetmentRange(1, "MRRLIMIT", RichTextBox1)
+        Dim RangeDialog As RSRevetmentRange = New RSRevetmentRange(1, "MRRLIMIT", RichTextBox1)
 
-        SPMForm.ShowDialog()
+        RangeDialog.ShowDialog()
 
     End Sub
 
     Private Sub MississippiRiverLeveesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MississippiRiverLeveesToolStripMenuItem1.Click
 
-        Dim SPMForm As RSRevetmentRange = New RSRevetmentRange(1, "MRLLIMIT", RichTextBox1)
-        SPMForm.ShowDialog()
+        Dim RangeDialog As RSRevetmentRange = New RSRevetmentRange(1, "MRLLIMIT", RichTextBox1)
+        RangeDialog.ShowDialog()
     End Sub
 
     Private Sub AtchafalyaRiverRevetmentsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AtchafalyaRiverRevetmentsToolStripMenuItem1.Click
-        Dim form3 As RSRevetmentRange = New RSRevetmentRange(300, "ATCRLMIT", RichTextBox1)
+        Dim RangeDialog As RSRevetmentRange = New RSRevetmentRange(300, "ATCRLMIT", RichTextBox1)
 
-        form3.ShowDialog()
+        RangeDialog.ShowDialog()
 
     End Sub
 
@@ -1533,17 +1533,17 @@ Public Class CrossSectionDisplay
 
     Private Sub OtherToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OtherToolStripMenuItem1.Click
 
-        Dim form1 As New RSRevetmentRange("OTHLIMIT", RichTextBox1)
-        form1.ShowDialog()
+        Dim RangeDialog As New RSRevetmentRange("OTHLIMIT", RichTextBox1)
+        RangeDialog.ShowDialog()
 
 
     End Sub
 
     Private Sub UPLFilesToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles UPLFilesToolStripMenuItem1.Click
 
-        Dim RSfileanalysis As New RSFileAnalysis
+        Dim FileAnalysisDialog As New RSFileAnalysis
 
-        RSfileanalysis.ShowDialog()
+        FileAnalysisDialog.ShowDialog()
         UpdateTextDisplay()
     End Sub
 
