@@ -757,9 +757,9 @@ namespace PelvaDex
                 }
 
                 List<double> lstDblXYCords = new List<double>();
-                foreach (ArrayList alCords in g_lstCrossOverPoints)
+                foreach (ArrayList alCoords in g_lstCrossOverPoints)
                 {
-                    foreach (object value in alCords)
+                    foreach (object value in alCoords)
                     {
                         if (value is double)
                             lstDblXYCords.Add((double)value);

@@ -1879,7 +1879,7 @@ namespace PelvaDex
         }
         #endregion
 
-        #region Draw Mics Objects
+        #region Draw Misc Objects
 
         public static CellElement CreateCrossOverCell(double dx, double dy, double sign)
         {

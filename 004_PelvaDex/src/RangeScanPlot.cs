@@ -15,12 +15,12 @@ namespace PelvaDex
 {
     class ProfileInfo
     {
-        int nPrfileCount = 0;
+        int nProfileCount = 0;
 
         public int ProfileCount
         {
-            get { return nPrfileCount; }
-            set { nPrfileCount = value; }
+            get { return nProfileCount; }
+            set { nProfileCount = value; }
         }
         public static List<ProfilePoints> lstProfilePoints = new List<ProfilePoints>();
 
@@ -56,11 +56,11 @@ namespace PelvaDex
         }
 
         public List<Point3d> WedgePoints = new List<Point3d>();
-        public ArrayList lstWegdeBox = new ArrayList();
+        public ArrayList lstWedgeBox = new ArrayList();
         public ArrayList WedgeBoxList
         {
-            get { return lstWegdeBox; }
-            set { lstWegdeBox = value; }
+            get { return lstWedgeBox; }
+            set { lstWedgeBox = value; }
         }
     }
 
