@@ -5,9 +5,6 @@ Imports System.IO
 
 Partial Public Class StabilityAnalyzer
 
-#Region "Support Classes"
-#End Region
-
 
 #Region "Method Prototype  --  GetMinimumFactor of Safety "
 	''' <summary>

@@ -3,11 +3,6 @@ Imports System.Math
 Partial Public Class StabilityAnalyzer
 
 
-#Region " Class Members "
-
-
-#End Region
-
     Public Sub FixProfiles(ByRef Profs As List(Of Profile))
         Dim NumProfs As Integer = Profs.Count - 1
         ' Strata must hold at least one item. When its first item is water, profile 0 is only

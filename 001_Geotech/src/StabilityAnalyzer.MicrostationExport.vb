@@ -3,13 +3,6 @@ Imports GeotechPlotLibrary
 Imports GeotechPlotLibrary.StabilityPlot
 Partial Public Class StabilityAnalyzer
 
-#Region " Private Members "
-
-#End Region
-
-#Region " Classwide Definitions "
-#End Region
-
 #Region " Public Methods "
 
 #Region "Export To Microstation"

@@ -6,10 +6,6 @@ Imports System.Math
 Partial Public Class StabilityAnalyzer
 
 
-#Region "Member Variables"
-
-#End Region
-
 #Region "Member Constants"
 
     'these constants are used in assigning banks... If modifying them, check the purpose on where they're used. 
@@ -894,9 +890,6 @@ Partial Public Class StabilityAnalyzer
         Return True
     End Function
 
-#End Region
-
-#Region "Messages"
 #End Region
 
 End Class
