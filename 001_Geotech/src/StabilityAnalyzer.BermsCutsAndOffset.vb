@@ -8,11 +8,11 @@ Partial Public Class StabilityAnalyzer
         '            Slope - the slope from the berm to the surface
         'Returns: true/false: was the berm successfully added
         '
-        Dim BeginingOfCut As SurfacePoint
+        Dim BeginningOfCut As SurfacePoint
         Dim cutOfBerm As SurfacePoint
         Dim b As Double
         Dim intercept As Double
-        Dim BeginingOfBerm As SurfacePoint
+        Dim BeginningOfBerm As SurfacePoint
         Dim theCutSlope As Double
         Dim NewProfile As Profile
         Dim BermProfile As Profile
@@ -30,29 +30,29 @@ Partial Public Class StabilityAnalyzer
         inverseLocationPoint.Y = Elevation1
         b = 0
         index = -999
-        BeginingOfCut = New SurfacePoint
+        BeginningOfCut = New SurfacePoint
         ' Every failure return comes before Profiles and Strata are touched. If the second berm
         ' fails, XSectionArea already holds the first berm's area.
-        If Calc.GetSurfaceIntersectionPoint(b, inverseLocationPoint, _profile, index, BeginingOfCut) = False Then
+        If Calc.GetSurfaceIntersectionPoint(b, inverseLocationPoint, _profile, index, BeginningOfCut) = False Then
             Dim msg As String
             msg = "Could not create berm at specified elevation."
             ts.TraceEvent(TraceEventType.Information, 1, msg)
             Trace.WriteLine(msg)
             Return False
         End If
-        BeginingOfBerm = New SurfacePoint
-        BeginingOfBerm.X = BeginingOfCut.X + Width1
-        BeginingOfBerm.Y = BeginingOfCut.Y
+        BeginningOfBerm = New SurfacePoint
+        BeginningOfBerm.X = BeginningOfCut.X + Width1
+        BeginningOfBerm.Y = BeginningOfCut.Y
         ' Slope1 is horizontal run per unit of drop, so the cut face falls to the right. With
         ' Slope1 = 3 it drops 1 for every 3 across. From a berm edge at (50, 20) the intercept is
         ' 20 + 50/3 = 36.67, and the far end at X = 10000 lies at Y = -3296.7.
         theCutSlope = -1 / Slope1
-        intercept = BeginingOfBerm.Y - theCutSlope * BeginingOfBerm.X
+        intercept = BeginningOfBerm.Y - theCutSlope * BeginningOfBerm.X
 
         LineToInverse = New SurfacePoint
         LineToInverse.X = 10000
         LineToInverse.Y = theCutSlope * LineToInverse.X + intercept
-        theLine = New Polyline(BeginingOfBerm, LineToInverse)
+        theLine = New Polyline(BeginningOfBerm, LineToInverse)
         cutOfBerm = New SurfacePoint
         If Calc.GetIntersectionPoint(theLine, _profile, cutOfBerm) = False Then
             Dim msg As String
@@ -68,21 +68,21 @@ Partial Public Class StabilityAnalyzer
         BermProfile = New Profile
         CreatedCut = False
         For i As Integer = 0 To _profile.Count - 1
-            If _profile(i).X < BeginingOfCut.X Then
+            If _profile(i).X < BeginningOfCut.X Then
                 Dim nsp As New SurfacePoint
                 nsp = _profile(i).Copy
                 NewProfile.Add(nsp)
-            ElseIf _profile(i).X >= BeginingOfCut.X And _profile(i).X <= cutOfBerm.X Then
+            ElseIf _profile(i).X >= BeginningOfCut.X And _profile(i).X <= cutOfBerm.X Then
                 If CreatedCut = False Then
                     CreatedCut = True
-                    NewProfile.Add(BeginingOfCut)
-                    NewProfile.Add(BeginingOfBerm)
+                    NewProfile.Add(BeginningOfCut)
+                    NewProfile.Add(BeginningOfBerm)
                     NewProfile.Add(cutOfBerm)
                 End If
                 BermProfile.Add(_profile(i))
             ElseIf _profile(i).X > cutOfBerm.X Then
                 ' With no vertex under the berm, the berm goes in before the first vertex past it.
-                If CreatedCut = False Then NewProfile.AddRange({BeginingOfCut, BeginingOfBerm, cutOfBerm}) : CreatedCut = True
+                If CreatedCut = False Then NewProfile.AddRange({BeginningOfCut, BeginningOfBerm, cutOfBerm}) : CreatedCut = True
                 Dim nsp As New SurfacePoint
                 nsp = _profile(i).Copy
                 NewProfile.Add(nsp)
@@ -91,8 +91,8 @@ Partial Public Class StabilityAnalyzer
         ' Walking back along the cut face, the berm and the cut start closes BermProfile into an
         ' outline, so its area is the cross-section removed.
         BermProfile.Add(cutOfBerm)
-        BermProfile.Add(BeginingOfBerm)
-        BermProfile.Add(BeginingOfCut)
+        BermProfile.Add(BeginningOfBerm)
+        BermProfile.Add(BeginningOfCut)
         XSectionArea = Calc.CalculateArea(BermProfile)
 
         ' Only the exact, case-sensitive string "SPLIT" cuts a second berm. Any other type gives a
@@ -103,26 +103,26 @@ Partial Public Class StabilityAnalyzer
             inverseLocationPoint.Y = Elevation2
             b = 0
             index = -999
-            Dim BeginingOfCut1 As New SurfacePoint
+            Dim BeginningOfCut1 As New SurfacePoint
             ' The second berm is cut into the already reshaped surface rather than Profiles(0), so
             ' both cuts end up in one surface and their areas add.
-            If Calc.GetSurfaceIntersectionPoint(b, inverseLocationPoint, NewProfile, index, BeginingOfCut1) = False Then
+            If Calc.GetSurfaceIntersectionPoint(b, inverseLocationPoint, NewProfile, index, BeginningOfCut1) = False Then
                 Dim msg As String
                 msg = "Could not create second berm at specified elevation."
                 ts.TraceEvent(TraceEventType.Information, 1, msg)
                 Trace.WriteLine(msg)
                 Return False
             End If
-            Dim BeginingOfBerm1 As New SurfacePoint
-            BeginingOfBerm1.X = BeginingOfCut1.X + Width2
-            BeginingOfBerm1.Y = BeginingOfCut1.Y
+            Dim BeginningOfBerm1 As New SurfacePoint
+            BeginningOfBerm1.X = BeginningOfCut1.X + Width2
+            BeginningOfBerm1.Y = BeginningOfCut1.Y
             theCutSlope = -1 / Slope2
-            intercept = BeginingOfBerm1.Y - theCutSlope * BeginingOfBerm1.X
+            intercept = BeginningOfBerm1.Y - theCutSlope * BeginningOfBerm1.X
 
             LineToInverse = New SurfacePoint
             LineToInverse.X = 10000
             LineToInverse.Y = theCutSlope * LineToInverse.X + intercept
-            theLine = New Polyline(BeginingOfBerm1, LineToInverse)
+            theLine = New Polyline(BeginningOfBerm1, LineToInverse)
             Dim cutOfBerm1 As New SurfacePoint
             If Calc.GetIntersectionPoint(theLine, NewProfile, cutOfBerm1) = False Then
                 Dim msg As String
@@ -143,28 +143,28 @@ Partial Public Class StabilityAnalyzer
             TempProfile = NewProfile.Copy
             NewProfile.Clear()
             For i As Integer = 0 To TempProfile.Count - 1
-                If TempProfile(i).X < BeginingOfCut1.X Then
+                If TempProfile(i).X < BeginningOfCut1.X Then
                     Dim nsp As New SurfacePoint
                     nsp = TempProfile(i).Copy
                     NewProfile.Add(nsp)
-                ElseIf TempProfile(i).X >= BeginingOfCut1.X And TempProfile(i).X <= cutOfBerm1.X Then
+                ElseIf TempProfile(i).X >= BeginningOfCut1.X And TempProfile(i).X <= cutOfBerm1.X Then
                     If CreatedCut = False Then
                         CreatedCut = True
-                        NewProfile.Add(BeginingOfCut1)
-                        NewProfile.Add(BeginingOfBerm1)
+                        NewProfile.Add(BeginningOfCut1)
+                        NewProfile.Add(BeginningOfBerm1)
                         NewProfile.Add(cutOfBerm1)
                     End If
                     BermProfile.Add(TempProfile(i))
                 ElseIf TempProfile(i).X > cutOfBerm1.X Then
-                    If CreatedCut = False Then NewProfile.AddRange({BeginingOfCut1, BeginingOfBerm1, cutOfBerm1}) : CreatedCut = True
+                    If CreatedCut = False Then NewProfile.AddRange({BeginningOfCut1, BeginningOfBerm1, cutOfBerm1}) : CreatedCut = True
                     Dim nsp As New SurfacePoint
                     nsp = TempProfile(i).Copy
                     NewProfile.Add(nsp)
                 End If
             Next
             BermProfile.Add(cutOfBerm1)
-            BermProfile.Add(BeginingOfBerm1)
-            BermProfile.Add(BeginingOfCut1)
+            BermProfile.Add(BeginningOfBerm1)
+            BermProfile.Add(BeginningOfCut1)
             XSectionArea = XSectionArea + Calc.CalculateArea(BermProfile)
         End If
 
@@ -213,13 +213,13 @@ Partial Public Class StabilityAnalyzer
         Dim CreatedCut As Boolean
         Dim theLine As Polyline
         Dim _profile As Profile = Profiles(0)
-        Dim BeginingOfCut As New SurfacePoint
-        BeginingOfCut.X = 0
-        BeginingOfCut.Y = Elevation1
+        Dim BeginningOfCut As New SurfacePoint
+        BeginningOfCut.X = 0
+        BeginningOfCut.Y = Elevation1
         b = 0
         index = -999
-        Dim BeginingOfBerm As New SurfacePoint
-        If Calc.GetSurfaceIntersectionPoint(b, BeginingOfCut, _profile, index, BeginingOfBerm) = False Then
+        Dim BeginningOfBerm As New SurfacePoint
+        If Calc.GetSurfaceIntersectionPoint(b, BeginningOfCut, _profile, index, BeginningOfBerm) = False Then
             Dim msg As String
             msg = "Could not create berm at specified elevation."
             ts.TraceEvent(TraceEventType.Information, 1, msg)
@@ -227,7 +227,7 @@ Partial Public Class StabilityAnalyzer
             Return False
         End If
         Dim EndOfBerm As New SurfacePoint
-        EndOfBerm.X = BeginingOfBerm.X + Width1
+        EndOfBerm.X = BeginningOfBerm.X + Width1
         EndOfBerm.Y = Elevation1
         theCutSlope = -1 / Slope1
         intercept = EndOfBerm.Y - theCutSlope * EndOfBerm.X
@@ -254,9 +254,9 @@ Partial Public Class StabilityAnalyzer
             Return False
         End If
 
-        BeginingOfCut = New SurfacePoint
-        BeginingOfCut.X = 0
-        BeginingOfCut.Y = Elevation2
+        BeginningOfCut = New SurfacePoint
+        BeginningOfCut.X = 0
+        BeginningOfCut.Y = Elevation2
         b = 0
         index = -999
         Dim EndOfPreviousBerm As New SurfacePoint
@@ -269,10 +269,10 @@ Partial Public Class StabilityAnalyzer
         LineToInverse.X = 10000
         LineToInverse.Y = theCutSlope * LineToInverse.X + intercept
         theLine = New Polyline(EndOfPreviousBerm, LineToInverse)
-        Dim BeginingOfBerm2 As New SurfacePoint
-        ' Only this last face is intersected with the ground, and BeginingOfBerm2 receives the
+        Dim BeginningOfBerm2 As New SurfacePoint
+        ' Only this last face is intersected with the ground, and BeginningOfBerm2 receives the
         ' point where it meets it.
-        If Calc.GetIntersectionPoint(theLine, _profile, BeginingOfBerm2) = False Then
+        If Calc.GetIntersectionPoint(theLine, _profile, BeginningOfBerm2) = False Then
             Dim msg As String
             msg = "Could not create berm with specified paramters."
             ts.TraceEvent(TraceEventType.Information, 1, msg)
@@ -288,22 +288,22 @@ Partial Public Class StabilityAnalyzer
         For i As Integer = 0 To _profile.Count - 1
             ' As in AddBerm, five new points replace the span, or go in before the first vertex
             ' past it where no vertex lies under the berm.
-            If _profile(i).X < BeginingOfBerm.X Then
+            If _profile(i).X < BeginningOfBerm.X Then
                 Dim nsp As New SurfacePoint
                 nsp = _profile(i).Copy
                 NewProfile.Add(nsp)
-            ElseIf _profile(i).X >= BeginingOfBerm.X And _profile(i).X <= BeginingOfBerm2.X Then
+            ElseIf _profile(i).X >= BeginningOfBerm.X And _profile(i).X <= BeginningOfBerm2.X Then
                 If CreatedCut = False Then
                     CreatedCut = True
-                    NewProfile.Add(BeginingOfBerm)
+                    NewProfile.Add(BeginningOfBerm)
                     NewProfile.Add(EndOfBerm)
                     NewProfile.Add(cutOfBerm)
                     NewProfile.Add(EndOfPreviousBerm)
-                    NewProfile.Add(BeginingOfBerm2)
+                    NewProfile.Add(BeginningOfBerm2)
                 End If
                 bermProfile.Add(_profile(i))
-            ElseIf _profile(i).X > BeginingOfBerm2.X Then
-                If CreatedCut = False Then NewProfile.AddRange({BeginingOfBerm, EndOfBerm, cutOfBerm, EndOfPreviousBerm, BeginingOfBerm2}) : CreatedCut = True
+            ElseIf _profile(i).X > BeginningOfBerm2.X Then
+                If CreatedCut = False Then NewProfile.AddRange({BeginningOfBerm, EndOfBerm, cutOfBerm, EndOfPreviousBerm, BeginningOfBerm2}) : CreatedCut = True
                 Dim nsp As New SurfacePoint
                 nsp = _profile(i).Copy
                 NewProfile.Add(nsp)
@@ -311,11 +311,11 @@ Partial Public Class StabilityAnalyzer
         Next
         ' The outline closes back through all five new points, so the area covers both berms and
         ' both faces.
-        bermProfile.Add(BeginingOfBerm2)
+        bermProfile.Add(BeginningOfBerm2)
         bermProfile.Add(EndOfPreviousBerm)
         bermProfile.Add(cutOfBerm)
         bermProfile.Add(EndOfBerm)
-        bermProfile.Add(BeginingOfBerm)
+        bermProfile.Add(BeginningOfBerm)
         XSectionArea = Calc.CalculateArea(bermProfile)
 
         Profiles.Insert(0, NewProfile)
@@ -347,7 +347,7 @@ Partial Public Class StabilityAnalyzer
         '
         Dim i, index As Integer
         Dim b As Double
-        Dim BeginingOfCut As SurfacePoint
+        Dim BeginningOfCut As SurfacePoint
         Dim cutOfBerm As SurfacePoint
         Dim CutInserted As Boolean
         Dim inverseLocationPoint As SurfacePoint
@@ -366,28 +366,28 @@ Partial Public Class StabilityAnalyzer
         inverseLocationPoint.Y = Elevation
         b = 0
         index = -999
-        BeginingOfCut = New SurfacePoint
-        If Calc.GetSurfaceIntersectionPoint(b, inverseLocationPoint, _profile, index, BeginingOfCut) = False Then
+        BeginningOfCut = New SurfacePoint
+        If Calc.GetSurfaceIntersectionPoint(b, inverseLocationPoint, _profile, index, BeginningOfCut) = False Then
             Dim msg As String
             msg = "Could not create cut at specified elevation."
             ts.TraceEvent(TraceEventType.Information, 1, msg)
             Trace.WriteLine(msg)
             Return False
         End If
-        Dim BeginingOfBerm As New SurfacePoint
+        Dim BeginningOfBerm As New SurfacePoint
         ' The back cut goes to the left. The berm edge is Width left of where the level meets the
         ' ground, and the face rises leftward. With Slope = 2 and the edge at (40, 10), the
         ' intercept is 30 and the far end at X = -10000 lies at Y = 5030.
-        BeginingOfBerm.X = BeginingOfCut.X - Width
-        BeginingOfBerm.Y = BeginingOfCut.Y
+        BeginningOfBerm.X = BeginningOfCut.X - Width
+        BeginningOfBerm.Y = BeginningOfCut.Y
         theCutSlope = -1 / Slope
         Dim bIntercept As Double
-        bIntercept = BeginingOfBerm.Y - theCutSlope * BeginingOfBerm.X
+        bIntercept = BeginningOfBerm.Y - theCutSlope * BeginningOfBerm.X
 
         LineToInverse = New SurfacePoint
         LineToInverse.X = -10000
         LineToInverse.Y = theCutSlope * LineToInverse.X + bIntercept
-        theLine = New Polyline(BeginingOfBerm, LineToInverse)
+        theLine = New Polyline(BeginningOfBerm, LineToInverse)
         cutOfBerm = New SurfacePoint
         If Calc.GetIntersectionPoint(theLine, _profile, cutOfBerm) = False Then
             Dim msg As String
@@ -413,11 +413,11 @@ Partial Public Class StabilityAnalyzer
                 If CutInserted = False Then
                     CutInserted = True
                     NewProfile.Add(cutOfBerm)
-                    NewProfile.Add(BeginingOfBerm)
-                    NewProfile.Add(BeginingOfCut)
-                    If _profile(i).X > BeginingOfCut.X Then NewProfile.Add(_profile(i).Copy)
+                    NewProfile.Add(BeginningOfBerm)
+                    NewProfile.Add(BeginningOfCut)
+                    If _profile(i).X > BeginningOfCut.X Then NewProfile.Add(_profile(i).Copy)
                 Else
-                    If _profile(i).X > BeginingOfCut.X Then
+                    If _profile(i).X > BeginningOfCut.X Then
                         Dim nsp As New SurfacePoint
                         nsp = _profile(i).Copy
                         NewProfile.Add(nsp)
@@ -428,10 +428,10 @@ Partial Public Class StabilityAnalyzer
         ' The cut-away area lies between the old ground and the cut face and berm.
         Dim removed As New Profile
         For Each pt As Point In _profile
-            If pt.X > cutOfBerm.X And pt.X < BeginingOfCut.X Then removed.Add(pt)
+            If pt.X > cutOfBerm.X And pt.X < BeginningOfCut.X Then removed.Add(pt)
         Next
-        removed.Add(BeginingOfCut)
-        removed.Add(BeginingOfBerm)
+        removed.Add(BeginningOfCut)
+        removed.Add(BeginningOfBerm)
         removed.Add(cutOfBerm)
         XSectionArea = Calc.CalculateArea(removed)
         Dim x As Integer = 0

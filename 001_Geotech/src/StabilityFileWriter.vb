@@ -22,10 +22,10 @@ Public Class StabilityFileWriter
         Dim stratum As Stratum
         Dim profile As ArrayList
         Dim profileIndex As Integer
-        Dim SurfaceEleviationIndex As Integer
+        Dim SurfaceElevationIndex As Integer
         Dim PrintBreak As Boolean
         Dim soilProperty As SoilProperties
-        Dim BorngIndex2 As Integer
+        Dim BoringIndex2 As Integer
         Dim UpliftIndex As Integer
         Dim StrataIndex As Integer
         Dim WedgeIndex As Integer
@@ -78,27 +78,27 @@ Public Class StabilityFileWriter
             For profileIndex = 0 To Analyzer.NumberOfStrata
                 'print the profile numbers
                 profile = Analyzer.Profiles(profileIndex)
-                SurfaceEleviationIndex = 0
+                SurfaceElevationIndex = 0
                 buf = ""
                 ' The blank line only separates profiles visually. MyReader skips blank lines.
                 OutputStream.WriteLine(buf)
                 BufLine = BufLine + 1
                 ' The loop runs to Count inclusive. The extra pass writes the 9999.9,0 terminator
                 ' that Read stops on.
-                For BorngIndex2 = 0 To profile.Count
-                    If BorngIndex2 <> profile.Count Then
-                        buf = buf & String.Format(Invariant, "{0},{1} ", profile(BorngIndex2).X, profile(BorngIndex2).Y)
+                For BoringIndex2 = 0 To profile.Count
+                    If BoringIndex2 <> profile.Count Then
+                        buf = buf & String.Format(Invariant, "{0},{1} ", profile(BoringIndex2).X, profile(BoringIndex2).Y)
                     Else
                         'put in delimiter
                         buf = buf & "9999.9,0"
                     End If
-                    SurfaceEleviationIndex = SurfaceEleviationIndex + 1
+                    SurfaceElevationIndex = SurfaceElevationIndex + 1
                     ' Four pairs per line, terminator included. For example, 6 points give one
                     ' line of 4 pairs and a second line of 2 pairs plus the terminator.
-                    If SurfaceEleviationIndex >= 4 Then
+                    If SurfaceElevationIndex >= 4 Then
                         OutputStream.WriteLine(buf.Trim)
                         BufLine = BufLine + 1
-                        SurfaceEleviationIndex = 0
+                        SurfaceElevationIndex = 0
                         buf = ""
                     End If
                 Next
@@ -114,20 +114,20 @@ Public Class StabilityFileWriter
             If Analyzer.UpliftControl = 2 Then
                 For UpliftIndex = 0 To Analyzer.NumberOfUpliftSurfaces - 1
                     profile = Analyzer.PiezometricProfiles(UpliftIndex)
-                    SurfaceEleviationIndex = 0
+                    SurfaceElevationIndex = 0
                     buf = ""
-                    For BorngIndex2 = 0 To profile.Count
-                        If BorngIndex2 <> profile.Count Then
-                            buf = buf & String.Format(Invariant, "{0},{1} ", profile(BorngIndex2).X, profile(BorngIndex2).Y)
+                    For BoringIndex2 = 0 To profile.Count
+                        If BoringIndex2 <> profile.Count Then
+                            buf = buf & String.Format(Invariant, "{0},{1} ", profile(BoringIndex2).X, profile(BoringIndex2).Y)
                         Else
                             'put in delimiter
                             buf = buf & "9999.9,0"
                         End If
-                        SurfaceEleviationIndex = SurfaceEleviationIndex + 1
-                        If SurfaceEleviationIndex >= 4 Then
+                        SurfaceElevationIndex = SurfaceElevationIndex + 1
+                        If SurfaceElevationIndex >= 4 Then
                             OutputStream.WriteLine(buf.Trim)
                             BufLine = BufLine + 1
-                            SurfaceEleviationIndex = 0
+                            SurfaceElevationIndex = 0
                             buf = ""
                         End If
                     Next
@@ -136,17 +136,17 @@ Public Class StabilityFileWriter
                         BufLine = BufLine + 1
                     End If
                 Next
-                SurfaceEleviationIndex = 0
+                SurfaceElevationIndex = 0
 
                 buf = ""
 
                 For Value = 0 To Analyzer.NumberOfStrata - 1
                     buf = buf & String.Format("{0} {1} ", Analyzer.Strata(Value).SelectorPair(0), Analyzer.Strata(Value).SelectorPair(1))
-                    SurfaceEleviationIndex = SurfaceEleviationIndex + 1
+                    SurfaceElevationIndex = SurfaceElevationIndex + 1
                     ' Six selector pairs per line. Read accepts pairs spread across any number of
                     ' lines.
-                    If SurfaceEleviationIndex >= MAX_UPLIFT_SELECTORS_PER_LINE Then
-                        SurfaceEleviationIndex = 0
+                    If SurfaceElevationIndex >= MAX_UPLIFT_SELECTORS_PER_LINE Then
+                        SurfaceElevationIndex = 0
                         OutputStream.WriteLine(buf.Trim)
                         BufLine = BufLine + 1
                         buf = ""
