@@ -756,22 +756,22 @@ namespace PelvaDex
                     iIndex++;
                 }
 
-                List<double> lstDblXYCords = new List<double>();
+                List<double> lstDblXYCoords = new List<double>();
                 foreach (ArrayList alCoords in g_lstCrossOverPoints)
                 {
                     foreach (object value in alCoords)
                     {
                         if (value is double)
-                            lstDblXYCords.Add((double)value);
+                            lstDblXYCoords.Add((double)value);
                     }
                 }
 
                 iIndex = 0;
-                for (; iIndex + 1 < lstDblXYCords.Count; iIndex += 2)
+                for (; iIndex + 1 < lstDblXYCoords.Count; iIndex += 2)
                 {
                     MicroStationDGN.Point3d new_Point3d = new MicroStationDGN.Point3d();
-                    new_Point3d.X = lstDblXYCords[iIndex];
-                    new_Point3d.Y = lstDblXYCords[iIndex + 1];
+                    new_Point3d.X = lstDblXYCoords[iIndex];
+                    new_Point3d.Y = lstDblXYCoords[iIndex + 1];
                     CrossOverPoints.Add(new_Point3d);
                 }
             }
